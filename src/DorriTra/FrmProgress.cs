@@ -1,0 +1,10 @@
+namespace DorriTra
+{
+    public partial class FrmProgress
+    {
+        public FrmProgress()
+        {
+            InitializeComponent();
+        }
+    }
+}
