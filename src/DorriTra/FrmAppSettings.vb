@@ -149,7 +149,7 @@ Public Class FrmAppSettings
                 End If
                 writer.WriteLine($"SQLUser={TxtSQLUser.Text}")
                 writer.WriteLine($"SQLPwd={TxtSQLPwd.Text}")
-                Dim connString As String = $"Data Source={TxtSQLServer.Text}\{TxtInstance.Text};Initial Catalog=MKDB1;Integrated Security={If(CmbAuthMode.Text = "Windows Authentication", "true", "false")};User ID={TxtSQLUser.Text};Password={TxtSQLPwd.Text}"
+                Dim connString As String = $"Data Source={TxtSQLServer.Text}\{TxtInstance.Text};Initial Catalog=MINONIA1;Integrated Security={If(CmbAuthMode.Text = "Windows Authentication", "true", "false")};User ID={TxtSQLUser.Text};Password={TxtSQLPwd.Text}"
                 writer.WriteLine($"MKDB1ConnectionString={connString}")
             End Using
         Catch ex As Exception

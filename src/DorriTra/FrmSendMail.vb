@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports System.IO
 Imports System.Net.Mail
 
 Namespace DorriTra
@@ -213,5 +214,78 @@ Public Class FrmSendMail
         Me.cacheTableSQL = Await CacheSettingsAsync()
         Me.Close()
     End Sub
+
+    Private Async Sub BtnSendBulkMail_Click(sender As Object, e As EventArgs) Handles BtnSendBulkMail.Click
+        Await SendBulkMailAsync(Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Sends the saved mail, or the given template, to each lead of the main grid that has an
+    ''' e-mail and MailSent = 0, at most AutoMailingLimit mails a day, and marks each lead sent.
+    ''' </summary>
+    Public Async Function SendBulkMailAsync(mailFile As String) As Task
+        If Not CheckInternetConnection() Then
+            MsgBox("Please check your Internet connection first and then click again!!", MsgBoxStyle.Information)
+            Exit Function
+        End If
+        Dim settings As DataTable = Await CacheSettingsAsync()
+        If settings Is Nothing Then Exit Function
+        Dim row As DataRow = settings.Rows(cacheSettingsTableRowIndex)
+        If My.Settings.MailSentDate.Date <> Today Then
+            My.Settings.MailSentDate = Today
+            My.Settings.MailsSentToday = 0
+        End If
+        Dim grid As DataGridView = FrmIMDataMGR.ADGV2
+        Dim leads As New List(Of DataGridViewRow)
+        If grid.Columns.Contains("MailSent") Then
+            leads = grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Convert.ToString(r.Cells("BEmail").Value).Contains("@") AndAlso Val(Convert.ToString(r.Cells("MailSent").Value)) = 0).ToList()
+        End If
+        Dim progress As New FrmProgress()
+        progress.ProgressBar1.Maximum = Math.Max(1, leads.Count)
+        progress.Show()
+        Dim sent As Integer = 0
+        Try
+            Using smtp As New SmtpClient(row("SmtpHost").ToString(), CInt(row("SmtpPort").ToString())),
+                  connection As New SqlConnection(ConnectionString)
+                smtp.EnableSsl = CBool(Trim(row("SSL").ToString()))
+                smtp.Credentials = New System.Net.NetworkCredential(row("FromMail").ToString(), row("FromPWD").ToString())
+                connection.Open()
+                For Each lead As DataGridViewRow In leads
+                    If My.Settings.MailsSentToday >= CInt(Val(My.Settings.AutoMailingLimit)) Then Exit For
+                    Dim address As String = Convert.ToString(lead.Cells("BEmail").Value).Trim()
+                    progress.lblStatus.Text = "Sending mail to: " & address
+                    Using mail As New MailMessage()
+                        mail.To.Add(address)
+                        mail.From = New MailAddress(row("FromMail").ToString(), row("CompanyName").ToString())
+                        mail.Subject = row("MailSubject").ToString()
+                        mail.IsBodyHtml = True
+                        mail.Body = File.ReadAllText(If(String.IsNullOrEmpty(mailFile), row("MailFile").ToString(), mailFile))
+                        For Each f As String In row("AttchPath").ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+                            mail.Attachments.Add(New Attachment(Trim(f)))
+                        Next
+                        Await smtp.SendMailAsync(mail)
+                    End Using
+                    Using command As New SqlCommand("Update LDetails Set Status=@LeadStatus, Remark1=@Remark1, ReminderDate=@ReminderDate, MailSent=1 Where QID=@QID", connection)
+                        command.Parameters.AddWithValue("@LeadStatus", "Details Sent")
+                        command.Parameters.AddWithValue("@Remark1", "Mail Sent")
+                        command.Parameters.AddWithValue("@ReminderDate", Date.Today.AddDays(7))
+                        command.Parameters.AddWithValue("@QID", Convert.ToString(lead.Cells("QID").Value))
+                        command.ExecuteNonQuery()
+                    End Using
+                    My.Settings.MailsSentToday += 1
+                    sent += 1
+                    progress.ProgressBar1.Value = sent
+                Next
+            End Using
+        Catch ex As Exception
+            LogError(ex)
+            MsgBox(ex.Message)
+        Finally
+            My.Settings.Save()
+            progress.Close()
+        End Try
+        LogTrace($"Bulk mail sent to {sent} leads.")
+        FrmIMDataMGR.BtnLoadData.PerformClick()
+    End Function
 End Class
 End Namespace

@@ -357,6 +357,10 @@ Public Class FrmStartup2
         ChkBoxAccount2.Checked = False
     End Sub
 
+    Private Sub LblCloseStartForm_Click(sender As Object, e As EventArgs) Handles LblCloseStartForm.Click
+        FrmStartup.Close()
+    End Sub
+
     Private Sub FrmStartup2_KeyPress(sender As Object, e As KeyPressEventArgs) Handles MyBase.KeyPress
         If e.KeyChar = Chr(13) Then ' Chr(13) represents Enter key
             LoginButton.PerformClick()

@@ -1,0 +1,11 @@
+Namespace DorriTra
+''' <summary>
+''' The start form: My.Application's main form. It stays out of sight and opens the login form
+''' at its own place; the program ends when it closes.
+''' </summary>
+Public Class FrmStartup
+    Private Sub FrmStartup_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        FrmStartup2.Show()
+    End Sub
+End Class
+End Namespace
