@@ -33,7 +33,6 @@ Partial Class FrmStartup
         Me.ClientSize = New System.Drawing.Size(1100, 400)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.Name = "FrmStartup"
-        Me.Opacity = 0R
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "DorriTra Manager"

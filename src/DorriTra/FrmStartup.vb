@@ -6,6 +6,7 @@ Namespace DorriTra
 Public Class FrmStartup
     Private Sub FrmStartup_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         FrmStartup2.Show()
+        Me.Hide()
     End Sub
 End Class
 End Namespace

@@ -1,0 +1,57 @@
+Imports System.Reflection
+
+''' <summary>Jobs J1 (start), J2 (log in) and J3 (change user).</summary>
+Public Class StartupTests
+    Private Shared Function ColumnCount(table As String, column As String) As Integer
+        Return CInt(Scalar("SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = @p0 AND COLUMN_NAME = @p1", table, column))
+    End Function
+
+    <Fact>
+    Public Sub StartOpensLoginAndPreparesTheDatabaseOnce()
+        StartProgram()
+        Assert.Equal(1, ColumnCount("LDetails", "ReminderDate"))
+        Assert.Equal(1, ColumnCount("LDetails", "MailSent"))
+        Assert.Equal(1, ColumnCount("Settings", "AutoMailPath"))
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM CompSettings")) >= 1)
+        Dim backup As String = Path.Combine(Application.StartupPath, "DataBackup", "DorriTraBackup-" & Today.ToString("dd-MM-yyyy") & ".bak")
+        Assert.True(File.Exists(backup), backup)
+
+        ' A second start of the login form adds no column twice.
+        Ui(Sub() Forms.FrmStartup2.Close())
+        Ui(Sub() Forms.FrmStartup2.Show())
+        Assert.Equal(1, ColumnCount("LDetails", "MailSent"))
+        Assert.Equal(1, ColumnCount("Settings", "MailFile"))
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordAndWrongUserTypeAreRefused()
+        Ui(Sub() Forms.FrmIMDataMGR.Hide())
+        TakeMessages()
+        LogIn("Admin", "wrong")
+        WaitFor(Function() TakeMessagesContain("Please provide correct credentials"))
+        LogIn("Admin", "Admin", asAdmin:=False)
+        WaitFor(Function() TakeMessagesContain("Please provide correct credentials"))
+        Assert.False(Ui(Function() Forms.FrmIMDataMGR.Visible))
+    End Sub
+
+    Private Shared Function TakeMessagesContain(text As String) As Boolean
+        Return TakeMessages().Any(Function(m) m.Contains(text))
+    End Function
+
+    <Fact>
+    Public Sub EnterKeyLogsInAndChangeUserBringsTheLoginBack()
+        If Not Ui(Function() Application.OpenForms.OfType(Of FrmStartup2)().Any()) Then StartProgram()
+        Ui(Sub()
+               Dim login As FrmStartup2 = Forms.FrmStartup2
+               login.UsernameTextBox.Text = "Admin"
+               login.PasswordTextBox.Text = "Admin"
+               login.AdminRadioButton.Checked = True
+               GetType(FrmStartup2).GetMethod("FrmStartup2_KeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).
+                   Invoke(login, {login, New KeyPressEventArgs(ChrW(13))})
+           End Sub)
+        WaitFor(Function() Forms.FrmIMDataMGR.Visible AndAlso SessionData.UserName = "Admin")
+        Ui(Sub() Forms.FrmIMDataMGR.BtnChangeUser.PerformClick())
+        Assert.False(Ui(Function() Forms.FrmIMDataMGR.Visible))
+        Assert.True(Ui(Function() Forms.FrmStartup2.Visible))
+    End Sub
+End Class

@@ -1,0 +1,54 @@
+''' <summary>
+''' Starts the program's own start path (the start form My.Application opens) and logs in, and
+''' reads the SQL Server stand-in's data for the tests.
+''' </summary>
+Friend Module TestProgram
+    Friend ReadOnly Property Forms As My.MyProject.MyForms
+        Get
+            Return My.MyProject.Forms
+        End Get
+    End Property
+
+    ''' <summary>Shows the start form, which opens the login form, as My.Application does.</summary>
+    Friend Sub StartProgram()
+        Ui(Sub() My.MySettings.Default.UserLoginFlag = "1")
+        Ui(Sub() Forms.FrmStartup.Show())
+        WaitFor(Function() Application.OpenForms.OfType(Of FrmStartup2)().Any(Function(f) f.Visible))
+    End Sub
+
+    Friend Sub LogIn(user As String, password As String, Optional asAdmin As Boolean = True)
+        If Not Ui(Function() Application.OpenForms.OfType(Of FrmStartup2)().Any()) Then StartProgram()
+        Ui(Sub()
+               Dim login As FrmStartup2 = Forms.FrmStartup2
+               login.UsernameTextBox.Text = user
+               login.PasswordTextBox.Text = password
+               login.AdminRadioButton.Checked = asAdmin
+               login.UserRadioButton.Checked = Not asAdmin
+               login.LoginButton.PerformClick()
+           End Sub)
+    End Sub
+
+    ''' <summary>Logs in as Admin unless the main window is already open, and waits for its load.</summary>
+    Friend Sub EnsureMainWindow()
+        If Ui(Function() Application.OpenForms.OfType(Of FrmIMDataMGR)().Any(Function(f) f.Visible)) Then Return
+        LogIn("Admin", "Admin")
+        WaitFor(Function() SessionData.LicStatus = "False")
+    End Sub
+
+    Friend Function Query(sql As String, ParamArray values() As Object) As DataTable
+        Dim table As New DataTable()
+        Using connection As New SqlConnection(GlobalVariables.ConnectionString),
+              adapter As New SqlDataAdapter(sql, connection)
+            For i As Integer = 0 To values.Length - 1
+                adapter.SelectCommand.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            adapter.Fill(table)
+        End Using
+        Return table
+    End Function
+
+    Friend Function Scalar(sql As String, ParamArray values() As Object) As Object
+        Dim table As DataTable = Query(sql, values)
+        Return If(table.Rows.Count = 0, Nothing, table.Rows(0)(0))
+    End Function
+End Module

@@ -1,0 +1,24 @@
+#!/usr/bin/env bash
+# Installs what is missing, builds everything, starts the stand-ins afresh and runs all tests
+# under Xvfb. Prints "N passed, N failed" and exits non-zero when a test fails.
+set -e
+cd "$(dirname "$0")/.."
+bash install.sh
+dotnet build tests/DorriTra.Tests.vbproj -nologo -v q
+bash stubs/up.sh --fresh
+. stubs/env.sh
+out=tests/bin/Debug/net48
+rm -f "$out"/DataBackup/*.bak "$out"/colset.json
+set +e
+(cd "$out" && xvfb-run -a -s "-screen 0 1400x900x24" mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@")
+rc=$?
+set -e
+python3 - "$out/results.xml" <<'PY'
+import sys, xml.etree.ElementTree as ET
+try:
+    a = ET.parse(sys.argv[1]).getroot().find('assembly')
+    print(f"{a.get('passed')} passed, {a.get('failed')} failed, {a.get('skipped')} skipped")
+except Exception as e:
+    print("no test results:", e)
+PY
+exit $rc
