@@ -268,5 +268,111 @@ Public Class FrmIMDataMGR
         Me.Hide()
         FrmStartup2.Show()
     End Sub
+
+    Private Sub ExportToExcelToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles ExportToExcelToolStripMenuItem1.Click
+        Try
+            Using dialog As New SaveFileDialog()
+                dialog.Filter = "Excel Files (*.xlsx)|*.xlsx"
+                dialog.FileName = "Leads.xlsx"
+                If dialog.ShowDialog() = DialogResult.OK Then ExportGridToExcel(dialog.FileName)
+            End Using
+        Catch ex As Exception
+            LogError(ex)
+            MessageBox.Show(ex.Message, "DorriTra Manager", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+    End Sub
+
+    Private Sub ImportExcelToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ImportExcelToolStripMenuItem.Click
+        Try
+            Using dialog As New OpenFileDialog()
+                dialog.Filter = "Excel Files (*.xlsx)|*.xlsx"
+                If dialog.ShowDialog() = DialogResult.OK Then ImportExcelToGrid(dialog.FileName)
+            End Using
+        Catch ex As Exception
+            LogError(ex)
+            MessageBox.Show(ex.Message, "DorriTra Manager", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Writes the visible columns of ADGV2 (and always column 1, the QId, which the loaded grid
+    ''' hides but ImportExcelToGrid needs) to the sheet "Leads": header texts in row 1, then one
+    ''' row per grid row. Dates stay dates, everything else is written as text.
+    ''' </summary>
+    Public Sub ExportGridToExcel(path As String)
+        Dim columns As New List(Of DataGridViewColumn)
+        For Each column As DataGridViewColumn In ADGV2.Columns
+            If column.Visible OrElse column.Index = 1 Then columns.Add(column)
+        Next
+        Using workbook As New ClosedXML.Excel.XLWorkbook()
+            Dim sheet = workbook.Worksheets.Add("Leads")
+            For c As Integer = 0 To columns.Count - 1
+                sheet.Cell(1, c + 1).Value = columns(c).HeaderText
+            Next
+            Dim r As Integer = 2
+            For Each row As DataGridViewRow In ADGV2.Rows
+                If row.IsNewRow Then Continue For
+                For c As Integer = 0 To columns.Count - 1
+                    Dim value As Object = row.Cells(columns(c).Index).Value
+                    If TypeOf value Is Date Then
+                        sheet.Cell(r, c + 1).Value = CDate(value)
+                    Else
+                        sheet.Cell(r, c + 1).Value = Convert.ToString(value)
+                    End If
+                Next
+                r += 1
+            Next
+            workbook.SaveAs(path)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Fills ADGV2, in the AddDataGridViewColumns layout, from the first sheet of the workbook:
+    ''' row 1 holds the headers, each sheet column goes to the grid column of the same header
+    ''' text (or of its name in ExcelHeaderAliases). Rows without a QId are skipped.
+    ''' </summary>
+    Public Sub ImportExcelToGrid(path As String)
+        ADGV2.DataSource = Nothing
+        ADGV2.Columns.Clear()
+        AddDataGridViewColumns()
+        Using workbook As New ClosedXML.Excel.XLWorkbook(path)
+            Dim sheet = workbook.Worksheet(1)
+            If sheet.LastCellUsed() Is Nothing Then Exit Sub
+            Dim lastRow As Integer = sheet.LastRowUsed().RowNumber()
+            Dim lastColumn As Integer = sheet.LastColumnUsed().ColumnNumber()
+            ' For each sheet column, the index of its grid column, or -1.
+            Dim target(lastColumn) As Integer
+            For c As Integer = 1 To lastColumn
+                Dim header As String = sheet.Cell(1, c).GetString().Trim()
+                If ExcelHeaderAliases.ContainsKey(header) Then header = ExcelHeaderAliases(header)
+                target(c) = -1
+                For Each column As DataGridViewColumn In ADGV2.Columns
+                    If String.Equals(column.HeaderText, header, StringComparison.OrdinalIgnoreCase) Then target(c) = column.Index
+                Next
+            Next
+            For r As Integer = 2 To lastRow
+                Dim values(ADGV2.Columns.Count - 1) As Object
+                For c As Integer = 1 To lastColumn
+                    If target(c) < 0 Then Continue For
+                    Dim cell = sheet.Cell(r, c)
+                    If cell.DataType = ClosedXML.Excel.XLDataType.DateTime Then
+                        values(target(c)) = cell.GetDateTime()
+                    Else
+                        values(target(c)) = cell.GetString().Trim()
+                    End If
+                Next
+                If Convert.ToString(values(1)) = "" Then Continue For
+                ADGV2.Rows.Add(values)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Headers of the grid that BtnLoadData shows which differ from those of AddDataGridViewColumns
+    ''' (the others, such as QID, Mobile, e-mail or Status, already match ignoring case).
+    ''' </summary>
+    Private ReadOnly ExcelHeaderAliases As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+        {"SrNo", "Serial"}, {"LeadDate", "Date"}, {"Company Name", "Company"}, {"LType", "Type"},
+        {"BState", "State"}, {"BCountry", "Country"}, {"BAddress", "Address"}, {"BReceiver", "Receiver"}}
 End Class
 End Namespace
