@@ -40,9 +40,10 @@ Public Class StartupTests
 
     <Fact>
     Public Sub EnterKeyLogsInAndChangeUserBringsTheLoginBack()
-        If Not Ui(Function() Application.OpenForms.OfType(Of FrmStartup2)().Any()) Then StartProgram()
+        StartProgram()
         Ui(Sub()
                Dim login As FrmStartup2 = Forms.FrmStartup2
+               login.Show()
                login.UsernameTextBox.Text = "Admin"
                login.PasswordTextBox.Text = "Admin"
                login.AdminRadioButton.Checked = True

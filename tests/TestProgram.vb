@@ -11,15 +11,17 @@ Friend Module TestProgram
 
     ''' <summary>Shows the start form, which opens the login form, as My.Application does.</summary>
     Friend Sub StartProgram()
+        If Ui(Function() Application.OpenForms.OfType(Of FrmStartup)().Any()) Then Return
         Ui(Sub() My.MySettings.Default.UserLoginFlag = "1")
         Ui(Sub() Forms.FrmStartup.Show())
         WaitFor(Function() Application.OpenForms.OfType(Of FrmStartup2)().Any(Function(f) f.Visible))
     End Sub
 
     Friend Sub LogIn(user As String, password As String, Optional asAdmin As Boolean = True)
-        If Not Ui(Function() Application.OpenForms.OfType(Of FrmStartup2)().Any()) Then StartProgram()
+        StartProgram()
         Ui(Sub()
                Dim login As FrmStartup2 = Forms.FrmStartup2
+               login.Show()
                login.UsernameTextBox.Text = user
                login.PasswordTextBox.Text = password
                login.AdminRadioButton.Checked = asAdmin
