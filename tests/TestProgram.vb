@@ -37,6 +37,11 @@ Friend Module TestProgram
         WaitFor(Function() SessionData.LicStatus = "False")
     End Sub
 
+    ''' <summary>Raises a form's handler directly, as a click does, for controls behind the licence lock.</summary>
+    Friend Sub Raise(form As Object, handler As String)
+        form.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, {form, EventArgs.Empty})
+    End Sub
+
     Friend Function Query(sql As String, ParamArray values() As Object) As DataTable
         Dim table As New DataTable()
         Using connection As New SqlConnection(GlobalVariables.ConnectionString),
