@@ -1,8 +1,9 @@
 # Stand-in for Microsoft SQL Server (TDS 7.4 over TCP, handing the T-SQL to SQLite), used by the
 # README's start and test commands. One SQLite file per catalog in the data folder; SQL Browser
-# (SSRP) answers on UDP so that "127.0.0.1\DORRITRA" finds the TCP port.
+# (SSRP) answers on UDP 1434 so that "127.0.0.1\DORRITRA" finds TCP port 1433.
 #   python3 stubs/sqlserver/sqlserver.py --data DIR     (DIR default /tmp/dorritra-stubs/sqlserver)
 # On a first start with an empty DIR it creates MINONIA1 from src/CreateDatabase.txt, then seed.sql.
+# DATE/DATETIME columns carry the collation DT (registered here): they compare as points in time.
 import argparse
 import datetime
 import decimal
@@ -18,16 +19,18 @@ import sys
 import threading
 import time
 import traceback
-import uuid
 
-HOST, TCP_PORT, UDP_PORT, INSTANCE = '127.0.0.1', 1433, 1434, 'DORRITRA'
-SERVER_NAME = 'DORRITRA-STUB'
-VERSION_TEXT = ('Microsoft SQL Server 2019 (RTM) - 15.0.2000.5 (X64) \n\tExpress Edition (64-bit) '
-                'on Linux (DorriTra stand-in on SQLite %s)' % sqlite3.sqlite_version)
+HOST, TCP_PORT, UDP_PORT, INSTANCE, SERVER_NAME = '127.0.0.1', 1433, 1434, 'DORRITRA', 'DORRITRA-STUB'
+VERSION_TEXT = ('Microsoft SQL Server 2019 (RTM) - 15.0.2000.5 (X64) \n\tExpress Edition (64-bit) on Linux '
+                '(DorriTra stand-in on SQLite %s)' % sqlite3.sqlite_version)
 COLLATION = b'\x09\x04\xd0\x00\x34'          # SQL_Latin1_General_CP1_CI_AS
 HERE = os.path.dirname(os.path.abspath(__file__))
 DATA_DIR = '/tmp/dorritra-stubs/sqlserver'
-SIDE = '__tsql_columns'
+SIDE = '__tsql_columns'                      # declared T-SQL column types, one table per catalog file
+INT_TYPES = {'tinyint': 1, 'smallint': 2, 'int': 4, 'bigint': 8}
+DATE_TYPES = {'date', 'datetime', 'datetime2', 'smalldatetime'}
+NUM_TYPES = {'float', 'real', 'decimal', 'numeric'}
+_tls = threading.local()
 
 
 def log(*a):
@@ -37,55 +40,36 @@ def log(*a):
 class SqlError(Exception):
     def __init__(self, number, msg, cls=16, state=1):
         Exception.__init__(self, msg)
-        self.number, self.msg, self.cls, self.state = number, msg, cls, state
+        self.number, self.msg, self.cls, self.state, self.partial = number, msg, cls, state, []
 
 
 # ---------------------------------------------------------------- dates and value conversion
-_ISO = re.compile(r'^\s*(\d{4})-(\d{1,2})-(\d{1,2})(?:[T ]+(\d{1,2}):(\d{2})(?::(\d{2})(?:\.(\d*))?)?\s*([AaPp][Mm])?)?\s*$')
-_MDY = re.compile(r'^\s*(\d{1,2})[/.-](\d{1,2})[/.-](\d{4})(?:\s+(\d{1,2}):(\d{2})(?::(\d{2})(?:\.(\d*))?)?\s*([AaPp][Mm])?)?\s*$')
-_YMD8 = re.compile(r'^\s*(\d{4})(\d{2})(\d{2})(?:\s+(\d{1,2}):(\d{2})(?::(\d{2})(?:\.(\d*))?)?)?\s*$')
-_TIME = re.compile(r'^\s*(\d{1,2}):(\d{2})(?::(\d{2})(?:\.(\d*))?)?\s*([AaPp][Mm])?\s*$')
-_FMTS = ('%d-%b-%Y', '%d %b %Y', '%b %d %Y', '%d-%b-%Y %H:%M:%S', '%d %b %Y %H:%M:%S',
-         '%b %d %Y %I:%M%p', '%b %d %Y %H:%M:%S', '%d-%B-%Y', '%B %d, %Y')
-
-
-def _mk(y, mo, d, h=None, mi=None, s=None, fr=None, ap=None):
-    h, mi, s = int(h or 0), int(mi or 0), int(s or 0)
-    if ap:
-        h = h % 12 + (12 if ap.lower() == 'pm' else 0)
-    us = int(((fr or '') + '000000')[:6])
-    return datetime.datetime(int(y), int(mo), int(d), h, mi, s, us)
+_TM = r'(?:[T ]+(\d{1,2}):(\d{2})(?::(\d{2})(?:\.(\d*))?)?\s*([AaPp][Mm])?)?\s*$'
+_ISO = re.compile(r'^\s*(\d{4})-(\d{1,2})-(\d{1,2})' + _TM)
+_MDY = re.compile(r'^\s*(\d{1,2})[/.-](\d{1,2})[/.-](\d{4})' + _TM)
+_YMD8 = re.compile(r'^\s*(\d{4})(\d{2})(\d{2})' + _TM)
+_FMTS = ('%d-%b-%Y', '%d %b %Y', '%b %d %Y', '%d-%b-%Y %H:%M:%S', '%d %b %Y %H:%M:%S', '%b %d %Y %I:%M%p')
 
 
 def parse_dt(v):
-    """Any date/time value -> datetime (or None when it is not one)."""
-    if v is None:
-        return None
-    if isinstance(v, datetime.datetime):
+    """Any date/time value -> datetime, or None when it is not one. 'MM/dd/yyyy' as us_english reads it."""
+    if v is None or isinstance(v, datetime.datetime):
         return v
-    if isinstance(v, datetime.date):
-        return datetime.datetime(v.year, v.month, v.day)
-    if isinstance(v, (int, float)) and not isinstance(v, bool):
+    if isinstance(v, (int, float)):
         return datetime.datetime(1900, 1, 1) + datetime.timedelta(days=v)
-    if isinstance(v, bytes):
-        v = v.decode('utf-8', 'replace')
-    s = str(v)
-    try:
-        m = _ISO.match(s)
-        if m:
-            return _mk(*m.groups())
-        m = _MDY.match(s)
+    s = v.decode('utf-8', 'replace') if isinstance(v, bytes) else str(v)
+    for rx, order in ((_ISO, (0, 1, 2)), (_MDY, (2, 0, 1)), (_YMD8, (0, 1, 2))):
+        m = rx.match(s)
         if m:
             g = m.groups()
-            return _mk(g[2], g[0], g[1], *g[3:])
-        m = _YMD8.match(s)
-        if m:
-            return _mk(*m.groups())
-        m = _TIME.match(s)
-        if m:
-            return _mk(1900, 1, 1, *m.groups())
-    except ValueError:
-        return None
+            h = int(g[3] or 0)
+            if g[7]:
+                h = h % 12 + (12 if g[7].lower() == 'pm' else 0)
+            try:
+                return datetime.datetime(int(g[order[0]]), int(g[order[1]]), int(g[order[2]]), h, int(g[4] or 0),
+                                         int(g[5] or 0), int(((g[6] or '') + '000000')[:6]))
+            except ValueError:
+                return None
     for f in _FMTS:
         try:
             return datetime.datetime.strptime(s.strip(), f)
@@ -108,183 +92,122 @@ def fmt_datetime2(d):
 
 @functools.lru_cache(maxsize=100000)
 def _dt_key(s):
-    d = parse_dt(s) if s and s[0].isdigit() else None
+    d = parse_dt(s) if s[:1].isdigit() else None
     return s if d is None else d.strftime('%Y-%m-%d %H:%M:%S.%f')
 
 
 def collate_dt(a, b):
-    """Collation DT of DATE/DATETIME columns: values compare as points in time, whatever the
-    text form (a DATE '2026-01-10' equals a DATETIME '2026-01-10 00:00:00.000', '12/01/2026' is
-    read as MM/dd/yyyy as SQL Server does with us_english)."""
+    """Collation DT: a DATE '2026-01-10' equals a DATETIME '2026-01-10 00:00:00.000' and '01/10/2026'."""
     ka, kb = _dt_key(a), _dt_key(b)
     return (ka > kb) - (ka < kb)
 
 
-INT_TYPES = {'tinyint': 1, 'smallint': 2, 'int': 4, 'bigint': 8}
-DATE_TYPES = {'date', 'datetime', 'datetime2', 'smalldatetime', 'time', 'datetimeoffset'}
-NUM_TYPES = {'float', 'real', 'decimal', 'numeric', 'money', 'smallmoney'}
-TEXT_TYPES = {'char', 'varchar', 'nchar', 'nvarchar', 'text', 'ntext', 'xml', 'uniqueidentifier', 'sysname'}
-_tls = threading.local()
-
-
 def conv_fail(v, t):
-    kind = 'nvarchar' if isinstance(v, str) else type(v).__name__
     if t in DATE_TYPES:
-        err = SqlError(241, 'Conversion failed when converting date and/or time from character string.')
+        _tls.err = SqlError(241, 'Conversion failed when converting date and/or time from character string.')
     else:
-        err = SqlError(245, "Conversion failed when converting the %s value '%s' to data type %s." % (kind, v, t))
-    _tls.err = err
-    raise ValueError(err.msg)
+        _tls.err = SqlError(245, "Conversion failed when converting the nvarchar value '%s' to data type %s." % (v, t))
+    raise ValueError(_tls.err.msg)
 
 
 def coerce(v, t):
     """What SQL Server does to a value stored into a column of type t."""
     if v is None or t is None:
         return v
-    t = t.lower()
     if t in DATE_TYPES:
-        if isinstance(v, str) and not v.strip():
-            v = '1900-01-01'
-        d = parse_dt(v)
+        d = parse_dt('1900-01-01' if isinstance(v, str) and not v.strip() else v)
         if d is None:
             conv_fail(v, t)
-        if t == 'date':
-            return fmt_date(d)
-        if t == 'time':
-            return d.strftime('%H:%M:%S.%f') + '0'
-        return fmt_datetime2(d) if t in ('datetime2', 'datetimeoffset') else fmt_datetime(d)
-    if t == 'bit':
-        if isinstance(v, str):
-            s = v.strip().lower()
-            if s in ('true', 'false'):
-                return 1 if s == 'true' else 0
-            try:
-                return 1 if float(s) else 0
-            except ValueError:
-                conv_fail(v, t)
-        return 1 if v else 0
-    if t in INT_TYPES:
-        if isinstance(v, str):
-            try:
-                return int(v.strip())
-            except ValueError:
-                try:
-                    return int(float(v.strip()))
-                except ValueError:
-                    conv_fail(v, t)
-        return int(v) if isinstance(v, float) else v
-    if t in NUM_TYPES and isinstance(v, str):
+        return fmt_date(d) if t == 'date' else fmt_datetime2(d) if t == 'datetime2' else fmt_datetime(d)
+    if isinstance(v, str) and (t == 'bit' or t in INT_TYPES or t in NUM_TYPES):
+        s = v.strip().lower()
+        if t == 'bit' and s in ('true', 'false'):
+            return int(s == 'true')
         try:
-            return float(v.strip()) if v.strip() else 0.0
+            f = int(s or 0) if re.match(r'^[-+]?\d*$', s) else float(s)
         except ValueError:
             conv_fail(v, t)
-    return v
+        return int(f != 0) if t == 'bit' else int(f) if t in INT_TYPES else f
+    if t == 'bit':
+        return 1 if v else 0
+    return int(v) if t in INT_TYPES and isinstance(v, float) else v
 
 
-# ---------------------------------------------------------------- SQLite functions
+PARTS = {'yy': 'year', 'yyyy': 'year', 'qq': 'quarter', 'q': 'quarter', 'mm': 'month', 'm': 'month', 'dd': 'day',
+         'd': 'day', 'dy': 'day', 'y': 'day', 'wk': 'week', 'ww': 'week', 'hh': 'hour', 'mi': 'minute',
+         'n': 'minute', 'ss': 'second', 's': 'second', 'ms': 'millisecond', 'dw': 'weekday'}
+
+
 def f_dateadd(part, n, d):
-    dt = parse_dt(d)
+    dt, part = parse_dt(d), PARTS.get(part.lower(), part.lower())
     if dt is None or n is None:
         return None
-    part, n = part.lower(), int(n)
-    if part in ('year', 'yy', 'yyyy', 'month', 'mm', 'm', 'quarter', 'qq', 'q'):
-        months = n * (12 if part in ('year', 'yy', 'yyyy') else 3 if part in ('quarter', 'qq', 'q') else 1)
-        y, m = divmod(dt.month - 1 + months, 12)
-        y += dt.year
-        day = min(dt.day, [31, 29 if y % 4 == 0 and (y % 100 or y % 400 == 0) else 28, 31, 30, 31, 30,
-                           31, 31, 30, 31, 30, 31][m])
-        dt = dt.replace(year=y, month=m + 1, day=day)
+    if part in ('year', 'quarter', 'month'):
+        y, m = divmod(dt.month - 1 + int(n) * {'year': 12, 'quarter': 3, 'month': 1}[part], 12)
+        last = (datetime.date(dt.year + y + (m + 1) // 12, (m + 1) % 12 + 1, 1) - datetime.timedelta(days=1)).day
+        dt = dt.replace(year=dt.year + y, month=m + 1, day=min(dt.day, last))
     else:
-        secs = {'day': 86400, 'dd': 86400, 'd': 86400, 'dy': 86400, 'y': 86400, 'dayofyear': 86400,
-                'week': 604800, 'wk': 604800, 'ww': 604800, 'weekday': 86400, 'dw': 86400,
-                'hour': 3600, 'hh': 3600, 'minute': 60, 'mi': 60, 'n': 60, 'second': 1, 'ss': 1,
-                's': 1, 'millisecond': 0.001, 'ms': 0.001}.get(part)
-        if secs is None:
-            raise ValueError('bad datepart')
-        dt = dt + datetime.timedelta(seconds=secs * n)
-    date_only = isinstance(d, str) and len(d.strip()) <= 10
-    return fmt_date(dt) if date_only else fmt_datetime(dt)
+        secs = {'day': 86400, 'weekday': 86400, 'week': 604800, 'hour': 3600, 'minute': 60, 'second': 1,
+                'millisecond': 0.001}[part]
+        dt = dt + datetime.timedelta(seconds=secs * int(n))
+    return fmt_date(dt) if isinstance(d, str) and len(d.strip()) <= 10 else fmt_datetime(dt)
 
 
 def f_datepart(part, d):
-    dt = parse_dt(d)
+    dt, part = parse_dt(d), PARTS.get(part.lower(), part.lower())
     if dt is None:
         return None
-    part = part.lower()
-    table = {'year': dt.year, 'yy': dt.year, 'yyyy': dt.year, 'month': dt.month, 'mm': dt.month,
-             'm': dt.month, 'day': dt.day, 'dd': dt.day, 'd': dt.day, 'hour': dt.hour, 'hh': dt.hour,
-             'minute': dt.minute, 'mi': dt.minute, 'n': dt.minute, 'second': dt.second, 'ss': dt.second,
-             's': dt.second, 'quarter': (dt.month - 1) // 3 + 1, 'qq': (dt.month - 1) // 3 + 1,
-             'dayofyear': dt.timetuple().tm_yday, 'dy': dt.timetuple().tm_yday,
-             'weekday': dt.isoweekday() % 7 + 1, 'dw': dt.isoweekday() % 7 + 1,
-             'millisecond': dt.microsecond // 1000, 'ms': dt.microsecond // 1000}
-    return table.get(part)
+    if part in ('year', 'month', 'day', 'hour', 'minute', 'second'):
+        return getattr(dt, part)
+    return {'quarter': (dt.month + 2) // 3, 'weekday': dt.isoweekday() % 7 + 1,
+            'millisecond': dt.microsecond // 1000}.get(part)
 
 
 def f_datediff(part, a, b):
-    da, db = parse_dt(a), parse_dt(b)
+    da, db, part = parse_dt(a), parse_dt(b), PARTS.get(part.lower(), part.lower())
     if da is None or db is None:
         return None
-    part = part.lower()
-    if part in ('year', 'yy', 'yyyy'):
-        return db.year - da.year
-    if part in ('month', 'mm', 'm'):
-        return (db.year - da.year) * 12 + db.month - da.month
-    if part in ('day', 'dd', 'd', 'dy', 'y'):
-        return (db.date() - da.date()).days
-    if part in ('week', 'wk', 'ww'):
-        return ((db.date() - da.date()).days + (da.isoweekday() % 7) - (db.isoweekday() % 7)) // 7
-    unit = {'hour': 3600, 'hh': 3600, 'minute': 60, 'mi': 60, 'n': 60, 'second': 1, 'ss': 1, 's': 1}.get(part, 1)
-    base = datetime.datetime(1900, 1, 1)
+    if part in ('year', 'month'):
+        return (db.year - da.year) * (12 if part == 'month' else 1) + (db.month - da.month if part == 'month' else 0)
+    if part in ('day', 'week'):
+        return (db.date() - da.date()).days // (7 if part == 'week' else 1)
+    unit, base = {'hour': 3600, 'minute': 60}.get(part, 1), datetime.datetime(1900, 1, 1)
     return int((db - base).total_seconds() // unit - (da - base).total_seconds() // unit)
 
 
 def f_tostr(v, style=None):
-    if v is None:
-        return None
-    if style is not None and isinstance(v, str):
-        d = parse_dt(v)
-        fmt = {101: '%m/%d/%Y', 103: '%d/%m/%Y', 104: '%d.%m.%Y', 105: '%d-%m-%Y', 110: '%m-%d-%Y',
-               111: '%Y/%m/%d', 112: '%Y%m%d', 23: '%Y-%m-%d', 120: '%Y-%m-%d %H:%M:%S',
-               108: '%H:%M:%S'}.get(int(style))
-        if d is not None and fmt:
-            return d.strftime(fmt)
-        if d is not None and int(style) in (121, 126):
-            return fmt_datetime(d)
-    if isinstance(v, float) and v.is_integer():
-        return str(int(v))
-    return v.decode('utf-8', 'replace') if isinstance(v, bytes) else str(v)
+    d = parse_dt(v) if style is not None and isinstance(v, str) else None
+    fmt = {101: '%m/%d/%Y', 103: '%d/%m/%Y', 105: '%d-%m-%Y', 112: '%Y%m%d', 23: '%Y-%m-%d',
+           120: '%Y-%m-%d %H:%M:%S'}.get(int(style)) if d else None
+    return d.strftime(fmt) if fmt else None if v is None else to_text(v)
 
 
-def f_charindex(needle, hay, start=1):
-    if needle is None or hay is None:
-        return None
-    return str(hay).lower().find(str(needle).lower(), max(int(start or 1), 1) - 1) + 1
+def to_text(v):
+    if isinstance(v, bytes):
+        return v.decode('utf-8', 'replace')
+    return str(int(v)) if isinstance(v, float) and v.is_integer() else str(v)
 
 
 def guarded(fn):
     def g(*a):
         try:
             return fn(*a)
-        except ValueError:
+        except (ValueError, KeyError):
             if getattr(_tls, 'err', None) is None:
                 _tls.err = SqlError(241, 'Conversion failed when converting date and/or time from character string.')
-            raise
+            raise ValueError(_tls.err.msg)
     return g
 
 
-# ---------------------------------------------------------------- T-SQL tokens
+# ---------------------------------------------------------------- T-SQL tokens and statements
 class Tok:
     __slots__ = ('k', 't')
 
     def __init__(self, k, t):
-        self.k, self.t = k, t
+        self.k, self.t = k, t        # kinds: str, qid (quoted name), id, num, var (@x), op
 
     def up(self):
         return self.t.upper() if self.k == 'id' else None
-
-    def __repr__(self):
-        return '%s:%s' % (self.k, self.t)
 
 
 _TOKRE = re.compile(r"""(?P<ws>\s+)|(?P<c1>--[^\n]*)|(?P<c2>/\*.*?\*/)|(?P<str>[Nn]?'(?:[^']|'')*')|
@@ -296,15 +219,11 @@ def tokenize(sql):
     out = []
     for m in _TOKRE.finditer(sql):
         k, t = m.lastgroup, m.group()
-        if k in ('ws', 'c1', 'c2'):
-            continue
         if k == 'str':
             out.append(Tok('str', t[1:] if t[0] in 'Nn' else t))
-        elif k == 'br':
-            out.append(Tok('qid', t[1:-1].replace(']]', ']')))
-        elif k == 'dq':
-            out.append(Tok('qid', t[1:-1].replace('""', '"')))
-        else:
+        elif k in ('br', 'dq'):
+            out.append(Tok('qid', t[1:-1].replace(']]', ']') if k == 'br' else t[1:-1].replace('""', '"')))
+        elif k not in ('ws', 'c1', 'c2'):
             out.append(Tok(k, t))
     return out
 
@@ -317,73 +236,51 @@ def match_paren(toks, i):
     """toks[i] is '(' -> index of its ')'."""
     depth = 0
     for j in range(i, len(toks)):
-        if is_op(toks[j], '('):
-            depth += 1
-        elif is_op(toks[j], ')'):
-            depth -= 1
-            if depth == 0:
-                return j
+        depth += is_op(toks[j], '(') - is_op(toks[j], ')')
+        if depth == 0:
+            return j
     raise SqlError(102, "Incorrect syntax near '('.")
 
 
-def split_top(toks, sep=','):
+def split_top(toks):
+    """Split on commas outside parentheses."""
     parts, cur, depth = [], [], 0
     for t in toks:
-        if is_op(t, '('):
-            depth += 1
-        elif is_op(t, ')'):
-            depth -= 1
-        if depth == 0 and ((is_op(t, sep)) or (t.k == 'id' and t.up() == sep)):
+        depth += is_op(t, '(') - is_op(t, ')')
+        if depth == 0 and is_op(t, ','):
             parts.append(cur)
             cur = []
         else:
             cur.append(t)
-    parts.append(cur)
-    return parts
+    return parts + [cur]
 
 
-STARTERS = {'SELECT', 'INSERT', 'UPDATE', 'DELETE', 'CREATE', 'ALTER', 'DROP', 'USE', 'BACKUP', 'SET',
-            'DECLARE', 'PRINT', 'TRUNCATE', 'EXEC', 'EXECUTE', 'IF', 'BEGIN', 'COMMIT', 'ROLLBACK',
-            'SAVE', 'GO', 'WHILE', 'RESTORE', 'GRANT', 'DENY', 'REVOKE'}
+STARTERS = {'SELECT', 'INSERT', 'UPDATE', 'DELETE', 'CREATE', 'ALTER', 'DROP', 'USE', 'BACKUP', 'SET', 'DECLARE',
+            'PRINT', 'TRUNCATE', 'EXEC', 'EXECUTE', 'IF', 'BEGIN', 'COMMIT', 'ROLLBACK', 'SAVE', 'GO', 'WHILE'}
 
 
 def split_statements(toks):
+    """A batch -> its statements, split at ';' and where a new statement starts without one."""
     stmts, cur, depth = [], [], 0
-    for i, t in enumerate(toks):
+    for t in toks:
         if is_op(t, ';') and depth == 0:
-            if cur:
-                stmts.append(cur)
+            stmts.append(cur)
             cur = []
             continue
-        if is_op(t, '('):
-            depth += 1
-        elif is_op(t, ')'):
-            depth -= 1
+        depth += is_op(t, '(') - is_op(t, ')')
         u = t.up()
         if depth == 0 and cur and u in STARTERS:
-            first = cur[0].up()
-            prev = cur[-1].up() or cur[-1].t
-            ups = [c.up() for c in cur]
-            part = False
-            if u == 'SELECT':
-                part = prev in ('UNION', 'ALL', 'EXCEPT', 'INTERSECT', '(') or \
-                    (first == 'INSERT' and 'VALUES' not in ups and 'SELECT' not in ups) or \
-                    (first == 'CREATE' and 'VIEW' in ups and 'SELECT' not in ups)
-            elif u == 'SET':
-                part = (first == 'UPDATE' and 'SET' not in ups) or first == 'ALTER'
-            elif u in ('DELETE', 'UPDATE', 'INSERT'):
-                part = prev in ('ON', 'FOR', 'AFTER', 'OF')
-            elif u in ('TRAN', 'TRANSACTION'):
-                part = True
-            elif u in ('COMMIT', 'ROLLBACK', 'SAVE') and first == 'BEGIN':
-                part = False
+            first, prev, ups = cur[0].up(), cur[-1].up() or cur[-1].t, [c.up() for c in cur]
+            part = {'SELECT': prev in ('UNION', 'ALL', 'EXCEPT', 'INTERSECT') or
+                    (first == 'INSERT' and 'VALUES' not in ups and 'SELECT' not in ups) or
+                    (first == 'CREATE' and 'VIEW' in ups and 'SELECT' not in ups),
+                    'SET': (first == 'UPDATE' and 'SET' not in ups) or first == 'ALTER',
+                    'IF': prev in ('TABLE', 'VIEW', 'INDEX', 'DATABASE')}.get(u, prev in ('ON', 'FOR', 'AFTER', 'OF'))
             if not part:
                 stmts.append(cur)
                 cur = []
         cur.append(t)
-    if cur:
-        stmts.append(cur)
-    return [s for s in stmts if not (len(s) == 1 and s[0].up() == 'GO')]
+    return [s for s in stmts + [cur] if s and not (len(s) == 1 and s[0].up() == 'GO')]
 
 
 def read_name(toks, i):
@@ -408,65 +305,48 @@ def qname(n):
     return '"' + n.replace('"', '""') + '"'
 
 
-# ---------------------------------------------------------------- type parsing
 def parse_type(toks, i):
-    """T-SQL data type at toks[i] -> ((dtype, maxlen, prec, scale), next index). maxlen -1 = MAX."""
+    """T-SQL data type at toks[i] -> ((dtype, maxlen, prec, scale), next index); maxlen -1 is MAX."""
     name = orig = toks[i].t.lower()
     i += 1
-    if name in ('double', 'national', 'character') and i < len(toks) and toks[i].k == 'id':
-        name = {'double': 'float', 'national': 'nvarchar', 'character': 'char'}[name]
-        i += 1
-        if i < len(toks) and toks[i].up() == 'VARYING':
-            name = 'nvarchar' if name == 'nvarchar' else 'varchar'
-            i += 1
     args = []
     if i < len(toks) and is_op(toks[i], '('):
         j = match_paren(toks, i)
         args = [a[0].t for a in split_top(toks[i + 1:j]) if a]
         i = j + 1
-    name = {'integer': 'int', 'dec': 'decimal', 'sysname': 'nvarchar', 'rowversion': 'binary',
-            'timestamp': 'binary', 'image': 'varbinary', 'ntext': 'nvarchar', 'text': 'varchar'}.get(name, name)
+    name = {'integer': 'int', 'dec': 'decimal', 'sysname': 'nvarchar', 'image': 'varbinary', 'ntext': 'nvarchar',
+            'text': 'varchar', 'money': 'decimal', 'smallmoney': 'decimal', 'xml': 'nvarchar'}.get(name, name)
     ln = prec = scale = None
     if name in ('char', 'varchar', 'nchar', 'nvarchar', 'binary', 'varbinary'):
         ln = -1 if args and args[0].upper() == 'MAX' else int(args[0]) if args else 1
-        ln = -1 if orig in ('ntext', 'text', 'image') else 128 if orig == 'sysname' else ln
+        ln = -1 if orig in ('ntext', 'text', 'image', 'xml') else 128 if orig == 'sysname' else ln
     elif name in ('decimal', 'numeric'):
-        prec = int(args[0]) if args else 18
-        scale = int(args[1]) if len(args) > 1 else 0
-    elif name in ('money', 'smallmoney'):
-        name, prec, scale = 'decimal', 19, 4
+        prec, scale = (19, 4) if 'money' in orig else (int(args[0]) if args else 18, int(args[1]) if args[1:] else 0)
     return (name, ln, prec, scale), i
 
 
 def sqlite_decl(t):
     d = t[0]
-    if d in INT_TYPES or d == 'bit':
-        return 'INTEGER'
-    if d in ('float', 'real'):
-        return 'REAL'
-    if d in ('decimal', 'numeric'):
-        return 'NUMERIC'
-    if d in DATE_TYPES:
-        return 'TEXT COLLATE DT'
-    if d in ('binary', 'varbinary'):
-        return 'BLOB'
-    return 'TEXT COLLATE NOCASE'
+    return ('INTEGER' if d in INT_TYPES or d == 'bit' else 'REAL' if d in ('float', 'real') else 'NUMERIC'
+            if d in NUM_TYPES else 'TEXT COLLATE DT' if d in DATE_TYPES else 'BLOB' if 'binary' in d
+            else 'TEXT COLLATE NOCASE')
 
 
-def type_from_decl(decl):
-    """Fallback for tables not in the side table: SQLite declared type -> T-SQL type."""
-    toks = tokenize(decl or 'nvarchar(max)')
-    try:
-        t, _ = parse_type(toks, 0)
-    except Exception:
-        t = ('nvarchar', -1, None, None)
-    if t[0] in INT_TYPES or t[0] in DATE_TYPES or t[0] in NUM_TYPES or t[0] in TEXT_TYPES or \
-            t[0] in ('bit', 'binary', 'varbinary', 'decimal'):
+def norm_type(t):
+    """Any column type -> one this server encodes in TDS (unknown types travel as NVARCHAR(MAX))."""
+    t = (tuple(t) + (None, None, None))[:4]
+    d, ln = t[0], t[1]
+    if d in ('char', 'varchar', 'nchar', 'nvarchar', 'binary', 'varbinary'):
+        bad = ln is None or ln < 0 or ln > (4000 if d[0] == 'n' else 8000)
+        return (d, -1 if bad else ln, None, None)
+    if d in INT_TYPES or d in DATE_TYPES or d in ('bit', 'float', 'real'):
         return t
+    if d in ('decimal', 'numeric'):
+        return (d, None, t[2] or 18, t[3] or 0)
     return ('nvarchar', -1, None, None)
 
 
-# ---------------------------------------------------------------- TDS encoding of results
+# ---------------------------------------------------------------- TDS encoding
 def b_varchar(s):
     b = s.encode('utf-16-le')
     return bytes([len(b) // 2]) + b
@@ -477,9 +357,10 @@ def us_varchar(s):
     return struct.pack('<H', len(b) // 2) + b
 
 
-def msg_token(tok, number, msg, cls, state=1, line=1):
-    body = struct.pack('<iBB', number, state, cls) + us_varchar(msg) + b_varchar(SERVER_NAME) + \
-        b_varchar('') + struct.pack('<i', line)
+def msg_token(tok, number, msg, cls, state=1):
+    """ERROR (0xAA) or INFO (0xAB) token."""
+    body = struct.pack('<iBB', number, state, cls) + us_varchar(msg) + b_varchar(SERVER_NAME) + b_varchar('') + \
+        struct.pack('<i', 1)
     return bytes([tok]) + struct.pack('<H', len(body)) + body
 
 
@@ -495,24 +376,6 @@ def done_token(tok, status, curcmd, count):
     return struct.pack('<BHHQ', tok, status, curcmd, count or 0)
 
 
-def norm_type(t):
-    d, ln = t[0], t[1]
-    if d in ('char', 'varchar', 'nchar', 'nvarchar', 'binary', 'varbinary'):
-        lim = 4000 if d[0] == 'n' else 8000
-        if ln is None or ln < 0 or ln > lim:
-            ln = -1
-        return (d, ln, None, None)
-    if d in ('text', 'xml', 'ntext', 'uniqueidentifier'):
-        return ('nvarchar', -1 if d != 'uniqueidentifier' else 36, None, None)
-    if d == 'datetimeoffset':
-        return ('datetime2', None, None, None)
-    if d in ('money', 'smallmoney'):
-        return ('decimal', None, 19, 4)
-    if d in INT_TYPES or d in DATE_TYPES or d in ('bit', 'float', 'real', 'decimal', 'numeric'):
-        return t
-    return ('nvarchar', -1, None, None)
-
-
 def dec_size(p):
     return 5 if p <= 9 else 9 if p <= 19 else 13 if p <= 28 else 17
 
@@ -521,91 +384,57 @@ def type_info(t):
     d, ln, p, s = t
     if d in INT_TYPES:
         return bytes([0x26, INT_TYPES[d]])
-    if d == 'bit':
-        return b'\x68\x01'
-    if d in ('float', 'real'):
-        return bytes([0x6d, 8 if d == 'float' else 4])
     if d in ('decimal', 'numeric'):
-        p = p or 18
-        return bytes([0x6a if d == 'decimal' else 0x6c, dec_size(p), p, s or 0])
-    if d == 'date':
-        return b'\x28'
-    if d == 'time':
-        return b'\x29\x07'
-    if d in ('datetime', 'smalldatetime'):
-        return b'\x6f\x08'
-    if d == 'datetime2':
-        return b'\x2a\x07'
+        return bytes([0x6a if d == 'decimal' else 0x6c, dec_size(p), p, s])
+    fixed = {'bit': b'\x68\x01', 'float': b'\x6d\x08', 'real': b'\x6d\x04', 'date': b'\x28', 'datetime': b'\x6f\x08',
+             'smalldatetime': b'\x6f\x08', 'datetime2': b'\x2a\x07'}
+    if d in fixed:
+        return fixed[d]
     code = {'nvarchar': 0xe7, 'nchar': 0xef, 'varchar': 0xa7, 'char': 0xaf, 'varbinary': 0xa5, 'binary': 0xad}[d]
     size = 0xffff if ln == -1 else ln * (2 if d[0] == 'n' else 1)
     return bytes([code]) + struct.pack('<H', size) + (b'' if 'binary' in d else COLLATION)
 
 
-def plp(b):
-    if b is None:
-        return b'\xff' * 8
-    return struct.pack('<Q', len(b)) + (struct.pack('<I', len(b)) + b if b else b'') + b'\x00\x00\x00\x00'
-
-
-def to_text(v):
-    if isinstance(v, bytes):
-        return v.decode('utf-8', 'replace')
-    if isinstance(v, float) and v.is_integer():
-        return str(int(v))
-    return str(v)
-
-
 def enc_value(t, v):
+    """One value of a ROW token, for a column of (normalized) type t."""
     d, ln, p, s = t
     try:
+        if v is None and ln is None:
+            return b'\x00'
         if d in INT_TYPES:
-            if v is None:
-                return b'\x00'
             n = INT_TYPES[d]
             return bytes([n]) + int(float(v) if isinstance(v, str) else v).to_bytes(n, 'little', signed=True)
         if d == 'bit':
-            if v is None:
-                return b'\x00'
             return b'\x01\x01' if coerce(v, 'bit') else b'\x01\x00'
         if d in ('float', 'real'):
-            if v is None:
-                return b'\x00'
             return b'\x08' + struct.pack('<d', float(v)) if d == 'float' else b'\x04' + struct.pack('<f', float(v))
         if d in ('decimal', 'numeric'):
-            if v is None:
-                return b'\x00'
-            q = int(decimal.Decimal(str(v)).scaleb(s or 0).to_integral_value(decimal.ROUND_HALF_UP))
-            n = dec_size(p or 18) - 1
-            return bytes([n + 1, 1 if q >= 0 else 0]) + abs(q).to_bytes(n, 'little')
+            q = int(decimal.Decimal(str(v)).scaleb(s).to_integral_value(decimal.ROUND_HALF_UP))
+            return bytes([dec_size(p), int(q >= 0)]) + abs(q).to_bytes(dec_size(p) - 1, 'little')
         if d in DATE_TYPES:
             dt = parse_dt(v)
             if dt is None:
                 return b'\x00'
-            days = dt.toordinal() - 1
-            t100 = ((dt.hour * 60 + dt.minute) * 60 + dt.second) * 10000000 + dt.microsecond * 10
+            days = (dt.toordinal() - 1).to_bytes(3, 'little')
             if d == 'date':
-                return b'\x03' + days.to_bytes(3, 'little')
-            if d == 'time':
-                return b'\x05' + t100.to_bytes(5, 'little')
+                return b'\x03' + days
+            t100 = ((dt.hour * 60 + dt.minute) * 60 + dt.second) * 10000000 + dt.microsecond * 10
             if d == 'datetime2':
-                return b'\x08' + t100.to_bytes(5, 'little') + days.to_bytes(3, 'little')
-            ticks = round((t100 / 10000000) * 300)
-            dd = (dt.date() - datetime.date(1900, 1, 1)).days
+                return b'\x08' + t100.to_bytes(5, 'little') + days
+            dd, ticks = (dt.date() - datetime.date(1900, 1, 1)).days, round(t100 * 3 / 100000)
             if ticks >= 300 * 86400:
                 dd, ticks = dd + 1, 0
             return b'\x08' + struct.pack('<iI', dd, ticks)
-        if 'binary' in d:
-            b = None if v is None else v if isinstance(v, bytes) else to_text(v).encode('utf-8')
+        if v is None:
+            b = None
+        elif 'binary' in d:
+            b = v if isinstance(v, bytes) else to_text(v).encode('utf-8')
         else:
-            if v is None:
-                b = None
-            else:
-                txt = to_text(v)
-                if d in ('nchar', 'char') and ln and ln > 0:
-                    txt = txt.ljust(ln)
-                b = txt.encode('utf-16-le') if d[0] == 'n' else txt.encode('cp1252', 'replace')
-        if ln == -1:
-            return plp(b)
+            txt = to_text(v).ljust(ln) if d in ('nchar', 'char') and ln > 0 else to_text(v)
+            b = txt.encode('utf-16-le') if d[0] == 'n' else txt.encode('cp1252', 'replace')
+        if ln == -1:           # PLP: total length, one chunk, terminator
+            return b'\xff' * 8 if b is None else struct.pack('<QI', len(b), len(b)) + b + b'\0\0\0\0' if b else \
+                b'\0' * 12
         return b'\xff\xff' if b is None else struct.pack('<H', len(b)) + b
     except (ValueError, TypeError, OverflowError, decimal.InvalidOperation):
         return enc_value(t, None)
@@ -616,160 +445,114 @@ def result_tokens(cols, rows):
     for name, t in cols:
         out += struct.pack('<IH', 0, 0x0009) + type_info(t) + b_varchar(name)
     for r in rows:
-        out += b'\xd1'
-        for (name, t), v in zip(cols, r):
-            out += enc_value(t, v)
+        out += b'\xd1' + b''.join(enc_value(t, v) for (_, t), v in zip(cols, r))
     return bytes(out)
 
 
-# ---------------------------------------------------------------- TDS decoding of RPC params
-def read_typeinfo(b, p):
-    t = b[p]
+# ---------------------------------------------------------------- TDS decoding of RPC parameters
+FIXED_LEN = {0x30: 1, 0x32: 1, 0x34: 2, 0x38: 4, 0x7f: 8, 0x3b: 4, 0x3d: 8, 0x3e: 8, 0x1f: 0}
+LONG_LEN = (0xa5, 0xad, 0xa7, 0xaf, 0xe7, 0xef)
+
+
+def read_param(b, p):
+    """One RPC parameter at b[p] -> (name, SQLite value, next offset)."""
+    n = b[p]
+    name = b[p + 1:p + 1 + n * 2].decode('utf-16-le')
+    p += 2 + n * 2                       # name and status flags
+    t, ti = b[p], {}
     p += 1
-    ti = {'t': t, 'len': None, 'scale': None}
-    fixed = {0x30: 1, 0x32: 1, 0x34: 2, 0x38: 4, 0x7f: 8, 0x3a: 4, 0x3b: 4, 0x3c: 8, 0x3d: 8, 0x3e: 8, 0x7a: 4, 0x1f: 0}
-    if t in fixed:
-        ti['len'] = fixed[t]
-    elif t in (0x24, 0x26, 0x68, 0x6d, 0x6e, 0x6f):
-        ti['len'] = b[p]
-        p += 1
-    elif t in (0x6a, 0x6c, 0x37, 0x3f):
-        ti['len'], ti['prec'], ti['scale'] = b[p], b[p + 1], b[p + 2]
-        p += 3
-    elif t == 0x28:
-        pass
-    elif t in (0x29, 0x2a, 0x2b):
-        ti['scale'] = b[p]
-        p += 1
-    elif t in (0xa5, 0xad, 0xa7, 0xaf, 0xe7, 0xef):
-        ti['len'] = struct.unpack_from('<H', b, p)[0]
-        p += 2
-        if t in (0xa7, 0xaf, 0xe7, 0xef):
-            p += 5
-    elif t == 0xf1:
-        ti['len'] = 0xffff
-        has_schema = b[p]
-        p += 1
-        if has_schema:
-            for _ in range(2):
-                p += 1 + b[p] * 2
-            p += 2 + struct.unpack_from('<H', b, p)[0] * 2
-    else:
-        raise SqlError(8016, 'The incoming tabular data stream (TDS) remote procedure call (RPC) protocol '
-                             'stream is incorrect. Parameter type 0x%02X is not supported by the stand-in.' % t)
-    return ti, p
-
-
-def read_value(b, p, ti):
-    t = ti['t']
-    if ti['len'] == 0xffff and t in (0xa5, 0xad, 0xa7, 0xaf, 0xe7, 0xef, 0xf1):
-        total = struct.unpack_from('<Q', b, p)[0]
-        p += 8
+    if t in FIXED_LEN:
+        ti['len'] = FIXED_LEN[t]
+    elif t in (0x26, 0x68, 0x6d, 0x6f):
+        ti['len'], p = b[p], p + 1
+    elif t in (0x6a, 0x6c):
+        ti['len'], ti['scale'], p = b[p], b[p + 2], p + 3
+    elif t in (0x29, 0x2a):
+        ti['scale'], p = b[p], p + 1
+    elif t in LONG_LEN:
+        ti['len'], p = struct.unpack_from('<H', b, p)[0], p + (2 if t in (0xa5, 0xad) else 7)
+    elif t != 0x28:
+        raise SqlError(8016, 'The incoming tabular data stream (TDS) remote procedure call (RPC) protocol stream is '
+                             'incorrect. Parameter %d (""%s""): type 0x%02X is not supported by the stand-in.'
+                             % (n, name, t))
+    if t in LONG_LEN and ti['len'] == 0xffff:          # PLP
+        total, p = struct.unpack_from('<Q', b, p)[0], p + 8
         if total == 0xffffffffffffffff:
-            return None, p
-        data = bytearray()
+            return name, None, p
+        raw = bytearray()
         while True:
-            n = struct.unpack_from('<I', b, p)[0]
-            p += 4
+            n, p = struct.unpack_from('<I', b, p)[0], p + 4
             if n == 0:
                 break
-            data += b[p:p + n]
-            p += n
-        raw = bytes(data)
-    elif t in (0xa5, 0xad, 0xa7, 0xaf, 0xe7, 0xef):
-        n = struct.unpack_from('<H', b, p)[0]
-        p += 2
+            raw, p = raw + b[p:p + n], p + n
+    elif t in LONG_LEN:
+        n, p = struct.unpack_from('<H', b, p)[0], p + 2
         if n == 0xffff:
-            return None, p
-        raw = b[p:p + n]
-        p += n
-    elif t in (0x30, 0x32, 0x34, 0x38, 0x7f, 0x3a, 0x3b, 0x3c, 0x3d, 0x3e, 0x7a, 0x1f):
-        n = ti['len']
-        raw = b[p:p + n]
-        p += n
+            return name, None, p
+        raw, p = b[p:p + n], p + n
+    elif t in FIXED_LEN:
+        raw, p = b[p:p + ti['len']], p + ti['len']
         if t == 0x1f:
-            return None, p
+            return name, None, p
     else:
-        n = b[p]
-        p += 1
+        n, p = b[p], p + 1
         if n == 0:
-            return None, p
-        raw = b[p:p + n]
-        p += n
-    return decode_value(t, ti, raw), p
+            return name, None, p
+        raw, p = b[p:p + n], p + n
+    return name, decode_value(t, ti, bytes(raw)), p
 
 
 def decode_value(t, ti, raw):
-    if t in (0xe7, 0xef, 0xf1):
+    if t in (0xe7, 0xef):
         return raw.decode('utf-16-le', 'replace')
     if t in (0xa7, 0xaf):
         return raw.decode('cp1252', 'replace')
     if t in (0xa5, 0xad):
-        return bytes(raw)
+        return raw
     if t in (0x30, 0x34, 0x38, 0x7f, 0x26):
-        return int.from_bytes(raw, 'little', signed=(t != 0x30 and len(raw) > 1))
+        return int.from_bytes(raw, 'little', signed=len(raw) > 1)
     if t in (0x32, 0x68):
-        return 1 if raw[0] else 0
+        return int(raw[0] != 0)
     if t in (0x3b, 0x3e, 0x6d):
         return struct.unpack('<f' if len(raw) == 4 else '<d', raw)[0]
-    if t in (0x3c, 0x7a, 0x6e):
-        if len(raw) == 4:
-            return struct.unpack('<i', raw)[0] / 10000.0
-        hi, lo = struct.unpack('<iI', raw)
-        return ((hi << 32) | lo) / 10000.0
-    if t in (0x6a, 0x6c, 0x37, 0x3f):
+    if t in (0x6a, 0x6c):
         q = int.from_bytes(raw[1:], 'little') * (1 if raw[0] else -1)
-        return q if not ti['scale'] else float(decimal.Decimal(q).scaleb(-ti['scale']))
-    if t in (0x3d, 0x3a, 0x6f):
-        if len(raw) == 4:
-            days, mins = struct.unpack('<HH', raw)
-            return fmt_datetime(datetime.datetime(1900, 1, 1) + datetime.timedelta(days=days, minutes=mins))
+        return float(decimal.Decimal(q).scaleb(-ti['scale'])) if ti['scale'] else q
+    if t in (0x3d, 0x6f):
         days, ticks = struct.unpack('<iI', raw)
-        ms = int(round(ticks * 10 / 3.0))
-        return fmt_datetime(datetime.datetime(1900, 1, 1) + datetime.timedelta(days=days, milliseconds=ms))
+        return fmt_datetime(datetime.datetime(1900, 1, 1) + datetime.timedelta(days=days, milliseconds=round(ticks * 10 / 3)))
     if t == 0x28:
         return fmt_date(datetime.date.fromordinal(int.from_bytes(raw, 'little') + 1))
-    if t in (0x29, 0x2a, 0x2b):
-        scale = ti['scale'] if ti['scale'] is not None else 7
-        tl = {0: 3, 1: 3, 2: 3, 3: 4, 4: 4, 5: 5, 6: 5, 7: 5}[scale]
-        secs = int.from_bytes(raw[:tl], 'little') / (10 ** scale)
-        tm = datetime.timedelta(seconds=secs)
-        if t == 0x29:
-            return (datetime.datetime(1900, 1, 1) + tm).strftime('%H:%M:%S.%f') + '0'
-        dt = datetime.datetime.fromordinal(int.from_bytes(raw[tl:tl + 3], 'little') + 1) + tm
-        if t == 0x2b:
-            dt += datetime.timedelta(minutes=struct.unpack('<h', raw[tl + 3:tl + 5])[0])
-        return fmt_datetime2(dt)
-    if t == 0x24:
-        return str(uuid.UUID(bytes_le=bytes(raw))).upper()
-    return None
+    scale = ti['scale']                   # TIME (0x29), DATETIME2 (0x2a)
+    tl = 3 if scale <= 2 else 4 if scale <= 4 else 5
+    tm = datetime.timedelta(seconds=int.from_bytes(raw[:tl], 'little') / 10 ** scale)
+    if t == 0x29:
+        return (datetime.datetime(1900, 1, 1) + tm).strftime('%H:%M:%S.%f')
+    return fmt_datetime2(datetime.datetime.fromordinal(int.from_bytes(raw[tl:tl + 3], 'little') + 1) + tm)
 
 
-# ---------------------------------------------------------------- catalogs
-VIRTUAL = {
-    '__is_tables': [('TABLE_CATALOG', ('nvarchar', 128)), ('TABLE_SCHEMA', ('nvarchar', 128)),
-                    ('TABLE_NAME', ('nvarchar', 128)), ('TABLE_TYPE', ('varchar', 10))],
-    '__is_columns': [('TABLE_CATALOG', ('nvarchar', 128)), ('TABLE_SCHEMA', ('nvarchar', 128)),
-                     ('TABLE_NAME', ('nvarchar', 128)), ('COLUMN_NAME', ('nvarchar', 128)),
-                     ('ORDINAL_POSITION', ('int',)), ('COLUMN_DEFAULT', ('nvarchar', 4000)),
-                     ('IS_NULLABLE', ('varchar', 3)), ('DATA_TYPE', ('nvarchar', 128)),
+# ---------------------------------------------------------------- catalogs and the session
+N128 = ('nvarchar', 128)
+VIRTUAL = {   # catalog views, filled into TEMP tables when a statement names them
+    '__is_tables': [('TABLE_CATALOG', N128), ('TABLE_SCHEMA', N128), ('TABLE_NAME', N128), ('TABLE_TYPE', ('varchar', 10))],
+    '__is_columns': [('TABLE_CATALOG', N128), ('TABLE_SCHEMA', N128), ('TABLE_NAME', N128), ('COLUMN_NAME', N128),
+                     ('ORDINAL_POSITION', ('int',)), ('IS_NULLABLE', ('varchar', 3)), ('DATA_TYPE', N128),
                      ('CHARACTER_MAXIMUM_LENGTH', ('int',)), ('NUMERIC_PRECISION', ('tinyint',)),
                      ('NUMERIC_SCALE', ('int',))],
-    '__sys_databases': [('name', ('nvarchar', 128)), ('database_id', ('int',)), ('create_date', ('datetime',)),
-                        ('state_desc', ('nvarchar', 60)), ('compatibility_level', ('tinyint',))],
+    '__sys_databases': [('name', N128), ('database_id', ('int',)), ('state_desc', ('nvarchar', 60))],
     '__sys_database_files': [('file_id', ('int',)), ('type', ('tinyint',)), ('type_desc', ('nvarchar', 60)),
-                             ('name', ('nvarchar', 128)), ('physical_name', ('nvarchar', 260)),
-                             ('state_desc', ('nvarchar', 60)), ('size', ('int',))],
-    '__sys_tables': [('name', ('nvarchar', 128)), ('object_id', ('int',)), ('schema_id', ('int',)),
-                     ('type', ('char', 2)), ('type_desc', ('nvarchar', 60))],
+                             ('name', N128), ('physical_name', ('nvarchar', 260)), ('size', ('int',))],
 }
 VIRT_NAMES = {('information_schema', 'tables'): '__is_tables', ('information_schema', 'columns'): '__is_columns',
-              ('sys', 'databases'): '__sys_databases', ('sys', 'database_files'): '__sys_database_files',
-              ('sys', 'tables'): '__sys_tables', ('sys', 'objects'): '__sys_tables'}
-
-
-def vtype(spec):
-    return (spec + (None, None, None))[:4]
+              ('sys', 'databases'): '__sys_databases', ('sys', 'database_files'): '__sys_database_files'}
+FUNC_RENAME = {'GETDATE': '__getdate', 'SYSDATETIME': '__getdate', 'GETUTCDATE': '__getutcdate', 'ISNULL': 'ifnull',
+               'LEN': '__len', 'SUBSTRING': 'substr', 'SCOPE_IDENTITY': '__scope_identity', 'DB_NAME': '__db_name',
+               'SERVERPROPERTY': '__serverproperty', 'DATALENGTH': 'length', 'CEILING': 'ceil'}
+HINTS = {'NOLOCK', 'ROWLOCK', 'READPAST', 'UPDLOCK', 'HOLDLOCK', 'TABLOCK', 'READUNCOMMITTED', 'INDEX'}
+CURCMD = {'SELECT': 0xc1, 'INSERT': 0xc3, 'DELETE': 0xc4, 'UPDATE': 0xc5}
+PROPS = {'productversion': '15.0.2000.5', 'edition': 'Express Edition (64-bit)', 'instancename': INSTANCE,
+         'servername': SERVER_NAME + '\\' + INSTANCE, 'machinename': SERVER_NAME, 'productlevel': 'RTM',
+         'collation': 'SQL_Latin1_General_CP1_CI_AS', 'engineedition': 4}
 
 
 def catalogs():
@@ -777,83 +560,57 @@ def catalogs():
 
 
 def find_catalog(name):
-    for c in catalogs():
-        if c.lower() == (name or '').lower():
-            return c
-    return None
+    return next((c for c in catalogs() if c.lower() == (name or '').lower()), None)
 
 
 def open_sqlite(path, session):
     con = sqlite3.connect(path, isolation_level=None, check_same_thread=False, timeout=15)
     con.create_collation('DT', collate_dt)
-    fns = [('__cv', 2, guarded(coerce)), ('__getdate', 0, lambda: fmt_datetime(datetime.datetime.now())),
-           ('__getutcdate', 0, lambda: fmt_datetime(datetime.datetime.utcnow())),
-           ('__to_date', 1, guarded(lambda v: coerce(v, 'date'))),
-           ('__to_datetime', 1, guarded(lambda v: coerce(v, 'datetime'))),
-           ('__dateadd', 3, guarded(f_dateadd)), ('__datediff', 3, guarded(f_datediff)),
-           ('__datepart', 2, guarded(f_datepart)), ('__tostr', 1, f_tostr), ('__tostr', 2, f_tostr),
-           ('__charindex', 2, f_charindex), ('__charindex', 3, f_charindex),
-           ('__len', 1, lambda v: None if v is None else len(to_text(v).rstrip(' '))),
-           ('__newid', 0, lambda: str(uuid.uuid4()).upper()),
-           ('__scope_identity', 0, lambda: session.scope_identity),
-           ('__db_name', 0, lambda: session.db),
-           ('__serverproperty', 1, lambda n: {'productversion': '15.0.2000.5', 'edition': 'Express Edition (64-bit)',
-                                              'servername': SERVER_NAME + '\\' + INSTANCE, 'instancename': INSTANCE,
-                                              'machinename': SERVER_NAME, 'productlevel': 'RTM',
-                                              'collation': 'SQL_Latin1_General_CP1_CI_AS',
-                                              'engineedition': 4}.get(str(n).lower()))]
-    for name, n, fn in fns:
+    for name, n, fn in [('__cv', 2, guarded(coerce)), ('__getdate', 0, lambda: fmt_datetime(datetime.datetime.now())),
+                        ('__getutcdate', 0, lambda: fmt_datetime(datetime.datetime.utcnow())),
+                        ('__to_date', 1, guarded(lambda v: coerce(v, 'date'))),
+                        ('__to_datetime', 1, guarded(lambda v: coerce(v, 'datetime'))),
+                        ('__dateadd', 3, guarded(f_dateadd)), ('__datediff', 3, guarded(f_datediff)),
+                        ('__datepart', 2, guarded(f_datepart)), ('__tostr', 1, f_tostr), ('__tostr', 2, f_tostr),
+                        ('__len', 1, lambda v: None if v is None else len(to_text(v).rstrip(' '))),
+                        ('__scope_identity', 0, lambda: session.scope_identity),
+                        ('__db_name', 0, lambda: session.db),
+                        ('__serverproperty', 1, lambda n: PROPS.get(str(n).lower()))]:
         con.create_function(name, n, fn)
-    con.execute('PRAGMA busy_timeout=15000')
     con.execute('CREATE TABLE IF NOT EXISTS %s (tbl TEXT COLLATE NOCASE, col TEXT COLLATE NOCASE, pos INTEGER, '
-                'dtype TEXT, maxlen INTEGER, prec INTEGER, scale INTEGER, is_identity INTEGER, nullable INTEGER, '
-                'PRIMARY KEY (tbl, col))' % SIDE)
+                'dtype TEXT, maxlen INTEGER, prec INTEGER, scale INTEGER, is_identity INTEGER, PRIMARY KEY (tbl, col))'
+                % SIDE)
     return con
 
 
-FUNC_RENAME = {'GETDATE': '__getdate', 'SYSDATETIME': '__getdate', 'GETUTCDATE': '__getutcdate',
-               'SYSUTCDATETIME': '__getutcdate', 'ISNULL': 'ifnull', 'LEN': '__len', 'SUBSTRING': 'substr',
-               'CHARINDEX': '__charindex', 'SCOPE_IDENTITY': '__scope_identity', 'NEWID': '__newid',
-               'DB_NAME': '__db_name', 'SERVERPROPERTY': '__serverproperty', 'DATALENGTH': 'length',
-               'CEILING': 'ceil'}
-HINTS = {'NOLOCK', 'ROWLOCK', 'READPAST', 'UPDLOCK', 'HOLDLOCK', 'TABLOCK', 'TABLOCKX', 'READUNCOMMITTED',
-         'READCOMMITTED', 'PAGLOCK', 'XLOCK', 'NOWAIT', 'SERIALIZABLE', 'REPEATABLEREAD', 'INDEX'}
-CURCMD = {'SELECT': 0xc1, 'INSERT': 0xc3, 'DELETE': 0xc4, 'UPDATE': 0xc5}
-
-
 class Result:
-    def __init__(self, pre=b'', cols=None, rows=None, curcmd=0, count=None, done=True):
-        self.pre, self.cols, self.rows, self.curcmd, self.count, self.done = pre, cols, rows, curcmd, count, done
+    """What one statement gives back: tokens before it, a result set or not, and its DONE."""
+    def __init__(self, pre=b'', cols=None, rows=None, curcmd=0, count=None):
+        self.pre, self.cols, self.rows, self.curcmd, self.count = pre, cols, rows, curcmd, count
+
+
+def new_ctx():
+    return {'virtual': set(), 'names': [], 'params': set()}
 
 
 class Session:
     """One client connection: its catalog, its SQLite connection and its T-SQL state."""
-    _spid = [50]
-    _lock = threading.Lock()
+    _spid, _lock = [50], threading.Lock()
 
     def __init__(self):
         with Session._lock:
             Session._spid[0] += 1
             self.spid = Session._spid[0]
-        self.db = self.login_db = None
-        self.con = None
-        self.scope_identity = None
-        self.rowcount = 0
-        self.fmtonly = False
+        self.db = self.login_db = self.con = self.scope_identity = None
+        self.rowcount, self.fmtonly = 0, False
 
-    # -- catalogs
     def use(self, name):
-        if name.lower() == 'master':
-            real, path = 'master', ':memory:'
-        else:
-            real = find_catalog(name)
-            if real is None:
-                raise SqlError(911, "Database '%s' does not exist. Make sure that the name is entered correctly." % name)
-            path = os.path.join(DATA_DIR, real + '.db')
+        real = 'master' if name.lower() == 'master' else find_catalog(name)
+        if real is None:
+            raise SqlError(911, "Database '%s' does not exist. Make sure that the name is entered correctly." % name)
         old = self.db or 'master'
-        if self.con is not None:
-            self.con.close()
-        self.con = open_sqlite(path, self)
+        self.close()
+        self.con = open_sqlite(':memory:' if real == 'master' else os.path.join(DATA_DIR, real + '.db'), self)
         self.db = real
         return envchange(1, real, old) + msg_token(0xab, 5701, "Changed database context to '%s'." % real, 0)
 
@@ -863,128 +620,88 @@ class Session:
             self.con = None
 
     def table_types(self, table):
-        """[(column, type, is_identity)] of a table or virtual table, in column order."""
-        low = table.lower()
-        if low in VIRTUAL:
-            return [(c, vtype(t), False) for c, t in VIRTUAL[low]]
-        rows = self.con.execute('SELECT col, dtype, maxlen, prec, scale, is_identity FROM %s WHERE tbl = ? '
-                                'ORDER BY pos' % SIDE, (table,)).fetchall()
+        """[(column, type, is_identity)] of a table or catalog view, in column order."""
+        if table.lower() in VIRTUAL:
+            return [(c, t, False) for c, t in VIRTUAL[table.lower()]]
+        rows = self.con.execute('SELECT col, dtype, maxlen, prec, scale, is_identity FROM %s WHERE tbl = ? ORDER BY pos'
+                                % SIDE, (table,)).fetchall()
         if rows:
-            return [(r[0], (r[1], r[2], r[3], r[4]), bool(r[5])) for r in rows]
-        info = self.con.execute('PRAGMA table_info(%s)' % qname(table)).fetchall()
-        return [(r[1], type_from_decl(r[2]), bool(r[5]) and (r[2] or '').upper() == 'INTEGER') for r in info]
+            return [(r[0], tuple(r[1:5]), bool(r[5])) for r in rows]
+        info = self.con.execute('PRAGMA table_info(%s)' % qname(table)).fetchall()   # a table made some other way
+        return [(r[1], parse_type(tokenize(r[2] or 'nvarchar(max)'), 0)[0], bool(r[5]) and (r[2] or '').upper() == 'INTEGER')
+                for r in info]
 
     def tables(self):
-        return [r[0] for r in self.con.execute("SELECT name FROM sqlite_master WHERE type IN ('table','view') "
-                                               "AND name NOT LIKE 'sqlite%' AND name NOT LIKE '\\_\\_%' ESCAPE '\\' "
-                                               "ORDER BY name")]
+        return [r[0] for r in self.con.execute("SELECT name FROM sqlite_master WHERE type IN ('table', 'view') AND "
+                                               "name NOT LIKE 'sqlite%' AND name NOT LIKE '\\_\\_%' ESCAPE '\\' ORDER BY name")]
 
     def refresh_virtual(self, name):
         cols = VIRTUAL[name]
-        decl = ', '.join('%s %s' % (qname(c), 'TEXT COLLATE NOCASE' if t[0] in TEXT_TYPES else 'TEXT COLLATE DT'
-                                    if t[0] in DATE_TYPES else 'INTEGER') for c, t in cols)
         self.con.execute('DROP TABLE IF EXISTS temp.%s' % name)
-        self.con.execute('CREATE TEMP TABLE %s (%s)' % (name, decl))
+        self.con.execute('CREATE TEMP TABLE %s (%s)' % (name, ', '.join(
+            '%s %s' % (qname(c), 'INTEGER' if t[0] in INT_TYPES else 'TEXT COLLATE NOCASE') for c, t in cols)))
         rows = []
         if name == '__sys_databases':
-            rows = [('master', 1, '2003-04-08 09:13:36.390', 'ONLINE', 150)]
-            for i, c in enumerate(catalogs()):
-                st = os.stat(os.path.join(DATA_DIR, c + '.db'))
-                rows.append((c, 5 + i, fmt_datetime(datetime.datetime.fromtimestamp(st.st_mtime)), 'ONLINE', 150))
-        elif name == '__sys_database_files':
-            if self.db != 'master':
-                path = os.path.abspath(os.path.join(DATA_DIR, self.db + '.db'))
-                rows = [(1, 0, 'ROWS', self.db, path, 'ONLINE', os.path.getsize(path) // 8192)]
-        elif name in ('__is_tables', '__sys_tables'):
-            for i, t in enumerate(self.tables()):
-                rows.append((self.db, 'dbo', t, 'BASE TABLE') if name == '__is_tables' else
-                            (t, 1000 + i, 1, 'U', 'USER_TABLE'))
+            rows = [('master', 1, 'ONLINE')] + [(c, 5 + i, 'ONLINE') for i, c in enumerate(catalogs())]
+        elif name == '__sys_database_files' and self.db != 'master':
+            path = os.path.abspath(os.path.join(DATA_DIR, self.db + '.db'))
+            rows = [(1, 0, 'ROWS', self.db, path, os.path.getsize(path) // 8192)]
+        elif name == '__is_tables':
+            rows = [(self.db, 'dbo', t, 'BASE TABLE') for t in self.tables()]
         elif name == '__is_columns':
             for t in self.tables():
-                for pos, (c, ty, ident) in enumerate(self.table_types(t), 1):
-                    ln = ty[1]
-                    prec = {'tinyint': 3, 'smallint': 5, 'int': 10, 'bigint': 19, 'float': 53, 'real': 24}.get(ty[0], ty[2])
-                    rows.append((self.db, 'dbo', t, c, pos, None, 'YES', ty[0], ln, prec,
-                                 0 if ty[0] in INT_TYPES else ty[3]))
+                for pos, (c, ty, _) in enumerate(self.table_types(t), 1):
+                    prec = {'tinyint': 3, 'smallint': 5, 'int': 10, 'bigint': 19, 'float': 53}.get(ty[0], ty[2])
+                    rows.append((self.db, 'dbo', t, c, pos, 'YES', ty[0], ty[1], prec, ty[3]))
         if rows:
             self.con.executemany('INSERT INTO temp.%s VALUES (%s)' % (name, ','.join('?' * len(cols))), rows)
 
-    # -- translation of T-SQL into SQLite
+    # -- T-SQL -> SQLite
     def tr(self, toks, ctx):
-        toks = fix_paging(toks)
-        out, i, n = [], 0, len(toks)
-        while i < n:
-            t = toks[i]
-            u = t.up()
-            nxt = toks[i + 1] if i + 1 < n else None
-            if t.k in ('id', 'qid') and is_op(nxt, '.') and i + 2 < n and toks[i + 2].k in ('id', 'qid'):
-                parts, j = read_name(toks, i)
+        toks, out, i = fix_top(toks), [], 0
+        while i < len(toks):
+            t, u = toks[i], toks[i].up()
+            nxt = toks[i + 1] if i + 1 < len(toks) else None
+            if t.k in ('id', 'qid') and is_op(nxt, '.') and i + 2 < len(toks) and toks[i + 2].k in ('id', 'qid'):
+                parts, i = read_name(toks, i)                    # [db].[dbo].[t], sys.x, INFORMATION_SCHEMA.x
                 low = [p.lower() for p in parts]
-                virt = None
-                for k in range(len(low) - 1):
-                    if (low[k], low[k + 1]) in VIRT_NAMES:
-                        virt = VIRT_NAMES[(low[k], low[k + 1])]
+                virt = [VIRT_NAMES[k] for k in zip(low, low[1:]) if k in VIRT_NAMES]
                 if virt:
-                    ctx['virtual'].add(virt)
-                    out.append(virt)
-                else:
-                    if 'dbo' in low[:-1]:
-                        parts = parts[low.index('dbo') + 1:]
-                    elif len(parts) >= 3 and parts[-2] == '':
-                        parts = parts[-1:]
-                    out.append('.'.join(qname(p) for p in parts))
-                    ctx['names'].extend(parts)
-                i = j
+                    ctx['virtual'].add(virt[0])
+                    out.append(virt[0])
+                    continue
+                parts = parts[low.index('dbo') + 1:] if 'dbo' in low[:-1] else parts[-1:] if '' in parts else parts
+                out.append('.'.join(qname(p) for p in parts))
+                ctx['names'].extend(parts)
                 continue
             if t.k == 'id' and is_op(nxt, '('):
-                if u in ('CONVERT', 'TRY_CONVERT', 'CAST', 'TRY_CAST'):
+                if u in ('CONVERT', 'TRY_CONVERT', 'CAST', 'TRY_CAST', 'DATEADD', 'DATEDIFF', 'DATEPART', 'YEAR',
+                         'MONTH', 'DAY'):
                     j = match_paren(toks, i + 1)
-                    inner = toks[i + 2:j]
-                    if u.endswith('CAST'):
-                        k = max(x for x in range(len(inner)) if inner[x].up() == 'AS')
-                        ty, _ = parse_type(inner, k + 1)
-                        out.append(self.cast(self.tr(inner[:k], ctx), ty, None))
-                    else:
-                        args = split_top(inner)
-                        ty, _ = parse_type(args[0], 0)
-                        out.append(self.cast(self.tr(args[1], ctx), ty, self.tr(args[2], ctx) if len(args) > 2 else None))
-                    i = j + 1
-                    continue
-                if u in ('DATEADD', 'DATEDIFF', 'DATEPART', 'YEAR', 'MONTH', 'DAY'):
-                    j = match_paren(toks, i + 1)
-                    args = split_top(toks[i + 2:j])
-                    if u in ('YEAR', 'MONTH', 'DAY'):
-                        out.append("__datepart('%s', %s)" % (u.lower(), self.tr(args[0], ctx)))
-                    else:
-                        rest = ', '.join(self.tr(a, ctx) for a in args[1:])
-                        out.append("__%s('%s', %s)" % (u.lower(), args[0][0].t.strip("'").lower(), rest))
+                    out.append(self.function(u, toks[i + 2:j], ctx))
                     i = j + 1
                     continue
                 if u in FUNC_RENAME:
                     out.append(FUNC_RENAME[u])
                     i += 1
                     continue
-                if u == 'WITH' and i + 2 < n and toks[i + 2].up() in HINTS:
+                if u == 'WITH' and i + 2 < len(toks) and toks[i + 2].up() in HINTS:    # table hints
                     i = match_paren(toks, i + 1) + 1
                     continue
-            if t.k == 'id':
-                if u == 'CURRENT_TIMESTAMP':
-                    out.append('__getdate()')
-                elif u in ('CLUSTERED', 'NONCLUSTERED'):
-                    pass
-                elif u == 'COLLATE' and nxt is not None:
-                    out.append('COLLATE ' + ('BINARY' if '_CS_' in nxt.t.upper() or nxt.t.upper().endswith('_BIN')
-                                             else 'NOCASE'))
-                    i += 2
-                    continue
-                else:
-                    out.append(t.t)
-                    ctx['names'].append(t.t)
-            elif t.k == 'qid':
-                out.append(qname(t.t))
+            if u == 'CURRENT_TIMESTAMP':
+                out.append('__getdate()')
+            elif u == 'COLLATE' and nxt is not None:
+                out.append('COLLATE ' + ('BINARY' if re.search(r'_CS_|_BIN', nxt.t.upper()) else 'NOCASE'))
+                i += 1
+            elif u in ('CLUSTERED', 'NONCLUSTERED'):
+                pass
+            elif t.k in ('id', 'qid'):
+                out.append(t.t if t.k == 'id' else qname(t.t))
                 ctx['names'].append(t.t)
             elif t.k == 'var':
-                out.append(self.sysvar(t.t, ctx))
+                out.append(self.variable(t.t, ctx))
+            elif is_op(t, '+') and (nxt is not None and nxt.k == 'str' or out and out[-1][:1] == "'"):
+                out.append('||')                                  # 'text' + x concatenates
             elif t.k == 'num' and t.t[:2].lower() == '0x':
                 out.append("X'%s'" % t.t[2:])
             else:
@@ -992,23 +709,30 @@ class Session:
             i += 1
         return join_sql(out)
 
-    def cast(self, expr, ty, style):
+    def function(self, u, inner, ctx):
+        if u in ('YEAR', 'MONTH', 'DAY'):
+            return "__datepart('%s', %s)" % (u.lower(), self.tr(inner, ctx))
+        if u.startswith('DATE'):
+            args = split_top(inner)
+            return "__%s('%s', %s)" % (u.lower(), args[0][0].t.strip("'").lower(),
+                                        ', '.join(self.tr(a, ctx) for a in args[1:]))
+        if u.endswith('CAST'):
+            k = max(x for x in range(len(inner)) if inner[x].up() == 'AS')
+            ty, expr, style = parse_type(inner, k + 1)[0], self.tr(inner[:k], ctx), None
+        else:
+            args = split_top(inner)
+            ty, expr = parse_type(args[0], 0)[0], self.tr(args[1], ctx)
+            style = self.tr(args[2], ctx) if len(args) > 2 else None
         d = ty[0]
-        if d == 'date':
-            return '(__to_date(%s) COLLATE DT)' % expr
         if d in DATE_TYPES:
-            return '(__to_datetime(%s) COLLATE DT)' % expr
-        if d in INT_TYPES:
-            return 'CAST(%s AS INTEGER)' % expr
+            return '(__to_%s(%s) COLLATE DT)' % ('date' if d == 'date' else 'datetime', expr)
+        if d in INT_TYPES or d in NUM_TYPES:
+            return 'CAST(%s AS %s)' % (expr, 'INTEGER' if d in INT_TYPES else 'REAL')
         if d == 'bit':
             return "__cv(%s, 'bit')" % expr
-        if d in NUM_TYPES:
-            return 'CAST(%s AS REAL)' % expr
-        if 'binary' in d:
-            return 'CAST(%s AS BLOB)' % expr
-        return '__tostr(%s%s)' % (expr, ', ' + style if style else '')
+        return 'CAST(%s AS BLOB)' % expr if 'binary' in d else '__tostr(%s%s)' % (expr, ', ' + style if style else '')
 
-    def sysvar(self, name, ctx):
+    def variable(self, name, ctx):
         u = name.upper()
         if not u.startswith('@@'):
             ctx['params'].add(name[1:].lower())
@@ -1019,14 +743,13 @@ class Session:
             return "'%s'" % lit.replace("'", "''")
         if u == '@@IDENTITY':
             return '__scope_identity()'
-        num = {'@@ROWCOUNT': self.rowcount, '@@SPID': self.spid, '@@ERROR': 0, '@@TRANCOUNT':
-               0 if self.con is None or not self.con.in_transaction else 1, '@@MAX_PRECISION': 38,
-               '@@TEXTSIZE': 2147483647}.get(u)
+        num = {'@@ROWCOUNT': self.rowcount, '@@SPID': self.spid, '@@ERROR': 0, '@@TEXTSIZE': 2147483647,
+               '@@TRANCOUNT': int(self.con is not None and self.con.in_transaction)}.get(u)
         return 'NULL' if num is None else str(num)
 
     # -- statements
     def execute(self, sql, params=None):
-        """Run a T-SQL batch -> list of Result; SqlError carries the results before it in .partial."""
+        """Run a T-SQL batch -> list of Result; a SqlError carries the results before it in .partial."""
         results = []
         try:
             for st in split_statements(tokenize(sql)):
@@ -1039,43 +762,31 @@ class Session:
         return results
 
     def statement(self, toks, params):
-        u = [t.up() for t in toks[:4]] + [None] * 4
-        first = u[0]
-        if first == 'SET':
+        u = [t.up() for t in toks[:3]] + [None] * 3
+        if u[0] == 'SET':                    # session options: FMTONLY is kept, the others are taken as given
+            if len(toks) > 1 and toks[1].k == 'var':
+                raise SqlError(137, 'Must declare the scalar variable "%s".' % toks[1].t)
             if u[1] == 'FMTONLY':
                 self.fmtonly = u[2] == 'ON'
-            elif len(toks) > 1 and toks[1].k == 'var':
-                raise SqlError(137, 'Must declare the scalar variable "%s".' % toks[1].t)
             return None
-        if first == 'USE':
-            parts, _ = read_name(toks, 1)
-            return Result(pre=self.use(parts[-1]), done=True)
-        if first in ('BEGIN', 'COMMIT', 'ROLLBACK', 'SAVE') and (first != 'BEGIN' or u[1] in ('TRAN', 'TRANSACTION')):
-            return Result(pre=self.tran(first))
-        if first == 'CREATE' and u[1] == 'DATABASE':
+        if u[0] == 'USE':
+            return Result(pre=self.use(read_name(toks, 1)[0][-1]))
+        if u[0] in ('COMMIT', 'ROLLBACK', 'SAVE') or (u[0] == 'BEGIN' and u[1] in ('TRAN', 'TRANSACTION')):
+            return Result(pre=self.tran(u[0]))
+        if u[0] == 'CREATE' and u[1] == 'DATABASE':
             return self.create_database(read_name(toks, 2)[0][-1])
-        if first == 'DROP' and u[1] == 'DATABASE':
-            return self.drop_database(read_name(toks, 2)[0][-1])
-        if first == 'ALTER' and u[1] == 'DATABASE':
+        if u[0] == 'ALTER' and u[1] == 'DATABASE':
             return Result()
-        if first == 'BACKUP':
+        if u[0] == 'BACKUP':
             return self.backup(toks, params)
-        if first == 'CREATE' and u[1] == 'TABLE':
-            return self.create_table(toks)
-        if first == 'ALTER' and u[1] == 'TABLE':
-            return self.alter_table(toks)
-        if first == 'DROP' and u[1] == 'TABLE':
-            return self.drop_table(toks)
-        if first == 'TRUNCATE' and u[1] == 'TABLE':
-            toks = [Tok('id', 'DELETE'), Tok('id', 'FROM')] + toks[2:]
-            first = 'DELETE'
-        if first == 'PRINT':
-            return Result(pre=msg_token(0xab, 0, ' '.join(t.t.strip("'") for t in toks[1:]), 0))
-        if first in ('SELECT', 'INSERT', 'UPDATE', 'DELETE', 'WITH') or \
-                (first == 'CREATE' and (u[1] in ('INDEX', 'VIEW') or u[2] == 'INDEX')) or \
-                (first == 'DROP' and u[1] in ('INDEX', 'VIEW')):
-            return self.dml(first, toks, params)
-        if first in ('EXEC', 'EXECUTE'):
+        if u[1] == 'TABLE' and u[0] in ('CREATE', 'ALTER', 'DROP'):
+            return getattr(self, u[0].lower() + '_table')(toks)
+        if u[0] == 'TRUNCATE' and u[1] == 'TABLE':
+            toks, u[0] = [Tok('id', 'DELETE'), Tok('id', 'FROM')] + toks[2:], 'DELETE'
+        if u[0] in ('SELECT', 'INSERT', 'UPDATE', 'DELETE', 'WITH') or \
+                (u[0] in ('CREATE', 'DROP') and ('INDEX' in u or 'VIEW' in u)):
+            return self.dml(u[0], toks, params)
+        if u[0] in ('EXEC', 'EXECUTE'):
             raise SqlError(2812, "Could not find stored procedure '%s'." % (toks[1].t if len(toks) > 1 else ''))
         raise SqlError(102, "Incorrect syntax near '%s'. (The SQL Server stand-in does not run %s statements.)"
                        % (toks[0].t, toks[0].t.upper()))
@@ -1089,7 +800,7 @@ class Session:
         if what == 'SAVE':
             return b''
         if self.con.in_transaction:
-            self.con.execute('COMMIT' if what == 'COMMIT' else 'ROLLBACK')
+            self.con.execute(what)
         return envchange(9 if what == 'COMMIT' else 10, b'', desc)
 
     def create_database(self, name):
@@ -1097,43 +808,30 @@ class Session:
             raise SqlError(1801, "Database '%s' already exists. Choose a different database name." % name)
         if not re.match(r'^[\w.-]+$', name):
             raise SqlError(102, "Incorrect syntax near '%s'." % name)
-        open_sqlite(os.path.join(DATA_DIR, name + '.db'), self).close()
+        open_sqlite(os.path.join(DATA_DIR, name + '.db'), self).close()      # ON PRIMARY (FILENAME=...) is ignored
         log('created database', name)
         return Result()
 
-    def drop_database(self, name):
-        real = find_catalog(name)
-        if real is None:
-            raise SqlError(3701, "Cannot drop the database '%s', because it does not exist or you do not have "
-                                 "permission." % name)
-        if real == self.db:
-            raise SqlError(3702, "Cannot drop database \"%s\" because it is currently in use." % real)
-        os.remove(os.path.join(DATA_DIR, real + '.db'))
-        return Result()
-
     def backup(self, toks, params):
+        """BACKUP DATABASE [db] TO DISK = @p|'path' WITH ...: a copy of the catalog file at that path."""
         parts, i = read_name(toks, 2)
-        real = find_catalog(parts[-1]) if parts else None
+        real = find_catalog(parts[-1] if parts else '')
         if real is None:
             raise SqlError(911, "Database '%s' does not exist. Make sure that the name is entered correctly."
-                           % (parts[-1] if parts else ''))
-        while i < len(toks) and toks[i].t != '=':
+                           % (parts or [''])[-1])
+        while i < len(toks) and not is_op(toks[i], '='):
             i += 1
-        if i + 1 >= len(toks):
-            raise SqlError(102, "Incorrect syntax near 'BACKUP'.")
-        v = toks[i + 1]
-        path = params.get(v.t[1:].lower()) if v.k == 'var' else v.t[1:-1].replace("''", "'")
+        v = toks[i + 1] if i + 1 < len(toks) else Tok('op', '')
+        path = params.get(v.t[1:].lower()) if v.k == 'var' else v.t[1:-1].replace("''", "'") if v.k == 'str' else None
         if path is None:
-            raise SqlError(137, 'Must declare the scalar variable "%s".' % v.t)
+            raise SqlError(102, "Incorrect syntax near 'DISK'.")
         target = str(path).replace('\\', '/')
         if not os.path.isdir(os.path.dirname(target) or '.'):
-            e = SqlError(3201, "Cannot open backup device '%s'. Operating system error 3(The system cannot find "
-                               "the path specified.)." % path)
-            raise e
-        src = sqlite3.connect(os.path.join(DATA_DIR, real + '.db'))
+            raise SqlError(3201, "Cannot open backup device '%s'. Operating system error 3(The system cannot find the "
+                                 "path specified.)." % path)
         if os.path.exists(target):
             os.remove(target)
-        dst = sqlite3.connect(target)
+        src, dst = sqlite3.connect(os.path.join(DATA_DIR, real + '.db')), sqlite3.connect(target)
         try:
             src.backup(dst)
         finally:
@@ -1147,83 +845,70 @@ class Session:
                                 '(1.000 MB/sec).' % pages, 0))
 
     def column_def(self, toks, ctx):
-        """T-SQL column definition -> (sqlite text, (dtype, maxlen, prec, scale), identity, nullable, pk)."""
-        name = toks[0].t
+        """T-SQL column definition -> (name, SQLite text, type, identity, primary key)."""
         ty, i = parse_type(toks, 1)
         ident = pk = False
-        nullable = True
         extra = []
         while i < len(toks):
             u = toks[i].up()
             if u == 'IDENTITY':
-                ident = True
-                i += 1
+                ident, i = True, i + 1
                 if i < len(toks) and is_op(toks[i], '('):
                     i = match_paren(toks, i) + 1
-            elif u == 'NOT' and i + 1 < len(toks) and toks[i + 1].up() == 'NULL':
-                nullable = False
-                i += 2
+                continue
+            if u == 'NOT' and i + 1 < len(toks) and toks[i + 1].up() == 'NULL':
+                extra.append('NOT NULL')
+                i += 1
             elif u == 'PRIMARY':
                 pk = True
-                i += 2
+            elif u == 'UNIQUE':
+                extra.append('UNIQUE')
+            elif u == 'CONSTRAINT':
+                i += 1
             elif u == 'DEFAULT':
-                j = i + 1
-                e = j if is_op(toks[j], '(') else j + 1
-                if e < len(toks) and is_op(toks[e], '('):
-                    e = match_paren(toks, e)
-                e += 1
-                expr = toks[j:e]
+                e = i + 1 if is_op(toks[i + 1], '(') else i + 2
+                e = match_paren(toks, e) + 1 if e < len(toks) and is_op(toks[e], '(') else e
+                expr = toks[i + 1:e]
                 if any(t.up() in ('GETDATE', 'SYSDATETIME', 'CURRENT_TIMESTAMP') for t in expr):
-                    extra.append("DEFAULT (strftime('%Y-%m-%d %H:%M:%f','now','localtime'))")
+                    extra.append("DEFAULT (strftime('%Y-%m-%d %H:%M:%f', 'now', 'localtime'))")
                 else:
                     extra.append('DEFAULT (%s)' % self.tr(expr, ctx))
                 i = e
-            elif u == 'UNIQUE':
-                extra.append('UNIQUE')
-                i += 1
-            elif u == 'CONSTRAINT':
-                i += 2
+                continue
             elif u in ('REFERENCES', 'CHECK', 'FOREIGN'):
                 break
-            else:
-                i += 1
-        decl = 'INTEGER PRIMARY KEY AUTOINCREMENT' if ident else sqlite_decl(ty)
-        sql = '%s %s%s %s' % (qname(name), decl, '' if nullable or ident else ' NOT NULL', ' '.join(extra))
-        return name, sql.strip(), ty, ident, nullable, pk
+            i += 1
+        if ident:
+            extra = ['PRIMARY KEY AUTOINCREMENT'] + [x for x in extra if x != 'NOT NULL']
+        sql = ' '.join([qname(toks[0].t), 'INTEGER' if ident else sqlite_decl(ty)] + extra)
+        return toks[0].t, sql, ty, ident, pk
 
     def record_columns(self, table, defs, start):
-        for pos, (name, _, ty, ident, nullable, _) in enumerate(defs, start):
-            self.con.execute('INSERT OR REPLACE INTO %s VALUES (?,?,?,?,?,?,?,?,?)' % SIDE,
-                             (table, name, pos, ty[0], ty[1], ty[2], ty[3], int(ident), int(nullable)))
+        for pos, (name, _, ty, ident, _) in enumerate(defs, start):
+            self.con.execute('INSERT OR REPLACE INTO %s VALUES (?,?,?,?,?,?,?,?)' % SIDE,
+                             (table, name, pos, ty[0], ty[1], ty[2], ty[3], int(ident)))
 
     def create_table(self, toks):
         parts, i = read_name(toks, 2)
-        table = parts[-1]
-        if not is_op(toks[i] if i < len(toks) else None, '('):
+        table = parts[-1] if parts else ''
+        if i >= len(toks) or not is_op(toks[i], '('):
             raise SqlError(102, "Incorrect syntax near '%s'." % table)
-        j = match_paren(toks, i)
-        ctx = new_ctx()
-        defs, table_pk, uniques = [], [], []
-        for item in split_top(toks[i + 1:j]):
-            if not item:
-                continue
-            k = 2 if item[0].up() == 'CONSTRAINT' else 0
-            head = item[k].up() if k < len(item) else None
-            if head in ('PRIMARY', 'UNIQUE'):
+        ctx, defs, keys = new_ctx(), [], []
+        for item in split_top(toks[i + 1:match_paren(toks, i)]):
+            k = 2 if item and item[0].up() == 'CONSTRAINT' else 0
+            head = item[k].up() if k < len(item) else 'CHECK'
+            if head in ('PRIMARY', 'UNIQUE'):                  # table constraints
                 p = next(x for x in range(k, len(item)) if is_op(item[x], '('))
-                cols = [c[0].t for c in split_top(item[p + 1:match_paren(item, p)]) if c]
-                (table_pk if head == 'PRIMARY' else uniques).append(cols)
-            elif head in ('FOREIGN', 'CHECK', 'INDEX') or k:
-                continue
-            else:
+                keys.append((head, [c[0].t for c in split_top(item[p + 1:match_paren(item, p)]) if c]))
+            elif head not in ('FOREIGN', 'CHECK', 'INDEX'):
                 defs.append(self.column_def(item, ctx))
-        idents = [d for d in defs if d[3]]
+        ident = [d[0].lower() for d in defs if d[3]]
         lines = [d[1] for d in defs]
-        pk_cols = table_pk[0] if table_pk else [d[0] for d in defs if d[5]]
-        if pk_cols and not (idents and [c.lower() for c in pk_cols] == [idents[0][0].lower()]):
-            lines.append(('UNIQUE (%s)' if idents else 'PRIMARY KEY (%s)') % ', '.join(qname(c) for c in pk_cols))
-        for cols in uniques:
-            lines.append('UNIQUE (%s)' % ', '.join(qname(c) for c in cols))
+        pk = next((cols for head, cols in keys if head == 'PRIMARY'), [d[0] for d in defs if d[4]])
+        for head, cols in ([('PRIMARY', pk)] if pk else []) + [k for k in keys if k[0] == 'UNIQUE']:
+            if [c.lower() for c in cols] != ident:             # the IDENTITY column is already the rowid key
+                lines.append('%s (%s)' % ('UNIQUE' if ident or head == 'UNIQUE' else 'PRIMARY KEY',
+                                          ', '.join(qname(c) for c in cols)))
         if table.lower() in [t.lower() for t in self.tables()]:
             raise SqlError(2714, "There is already an object named '%s' in the database." % table)
         self.run('CREATE TABLE %s (%s)' % (qname(table), ', '.join(lines)), {})
@@ -1231,52 +916,35 @@ class Session:
         self.record_columns(table, defs, 1)
         return Result()
 
-    def existing_table(self, name):
-        for t in self.tables():
-            if t.lower() == name.lower():
-                return t
-        raise SqlError(4902, "Cannot find the object \"%s\" because it does not exist or you do not have "
-                             "permissions." % name)
-
     def alter_table(self, toks):
+        """ALTER TABLE t ADD c type [, c2 type]; other ALTER TABLE forms are taken and ignored."""
         parts, i = read_name(toks, 2)
-        table = self.existing_table(parts[-1])
-        verb = toks[i].up() if i < len(toks) else None
+        table = next((t for t in self.tables() if t.lower() == (parts or [''])[-1].lower()), None)
+        if table is None:
+            raise SqlError(4902, 'Cannot find the object "%s" because it does not exist or you do not have '
+                                 'permissions.' % (parts or [''])[-1])
+        if i >= len(toks) or toks[i].up() != 'ADD' or i + 1 >= len(toks) or \
+                toks[i + 1].up() in ('CONSTRAINT', 'PRIMARY', 'UNIQUE', 'FOREIGN', 'CHECK', 'DEFAULT'):
+            return Result()
         cur = self.table_types(table)
-        if verb == 'ADD':
-            if i + 1 < len(toks) and toks[i + 1].up() in ('CONSTRAINT', 'PRIMARY', 'UNIQUE', 'FOREIGN', 'CHECK',
-                                                           'DEFAULT'):
-                return Result()
-            ctx = new_ctx()
-            defs = [self.column_def(item, ctx) for item in split_top(toks[i + 1:]) if item]
-            names = [c[0].lower() for c in cur]
-            for d in defs:
-                if d[0].lower() in names:
-                    raise SqlError(2705, "Column names in each table must be unique. Column name '%s' in table '%s' "
-                                         "is specified more than once." % (d[0], table))
-            if not [r for r in self.con.execute('SELECT 1 FROM %s WHERE tbl = ?' % SIDE, (table,))]:
-                self.record_columns(table, [(c, '', t, ident, True, False) for c, t, ident in cur], 1)
-            for d in defs:
-                self.run('ALTER TABLE %s ADD COLUMN %s' % (qname(table), d[1].replace(' UNIQUE', '')), {})
-            self.record_columns(table, defs, len(cur) + 1)
-        elif verb == 'DROP' and i + 1 < len(toks) and toks[i + 1].up() == 'COLUMN':
-            for item in split_top(toks[i + 2:]):
-                self.run('ALTER TABLE %s DROP COLUMN %s' % (qname(table), qname(item[0].t)), {})
-                self.con.execute('DELETE FROM %s WHERE tbl = ? AND col = ?' % SIDE, (table, item[0].t))
-        elif verb == 'ALTER' and i + 1 < len(toks) and toks[i + 1].up() == 'COLUMN':
-            ty, _ = parse_type(toks, i + 3)
-            self.con.execute('UPDATE %s SET dtype=?, maxlen=?, prec=?, scale=? WHERE tbl=? AND col=?' % SIDE,
-                             (ty[0], ty[1], ty[2], ty[3], table, toks[i + 2].t))
+        defs = [self.column_def(item, new_ctx()) for item in split_top(toks[i + 1:]) if item]
+        for d in defs:
+            if d[0].lower() in [c[0].lower() for c in cur]:
+                raise SqlError(2705, "Column names in each table must be unique. Column name '%s' in table '%s' is "
+                                     "specified more than once." % (d[0], table))
+        if not self.con.execute('SELECT 1 FROM %s WHERE tbl = ?' % SIDE, (table,)).fetchall():
+            self.record_columns(table, [(c, '', t, ident, False) for c, t, ident in cur], 1)
+        for d in defs:
+            self.run('ALTER TABLE %s ADD COLUMN %s' % (qname(table), d[1].replace(' UNIQUE', '')), {})
+        self.record_columns(table, defs, len(cur) + 1)
         return Result()
 
     def drop_table(self, toks):
-        i = 2
-        if len(toks) > 3 and toks[2].up() == 'IF' and toks[3].up() == 'EXISTS':
-            i = 4
-        for item in split_top(toks[i:]):
-            name = read_name(item, 0)[0][-1]
+        exists = len(toks) > 3 and toks[2].up() == 'IF' and toks[3].up() == 'EXISTS'
+        for item in split_top(toks[4 if exists else 2:]):
+            name = (read_name(item, 0)[0] or [''])[-1]
             if name.lower() not in [t.lower() for t in self.tables()]:
-                if i == 4:
+                if exists:
                     continue
                 raise SqlError(3701, "Cannot drop the table '%s', because it does not exist or you do not have "
                                      "permission." % name)
@@ -1285,83 +953,50 @@ class Session:
         return Result()
 
     def wrap_writes(self, first, toks):
-        """Wrap values stored into typed columns in __cv(value, type), as SQL Server converts them."""
+        """INSERT ... VALUES / UPDATE ... SET: values for typed columns go through __cv(value, type)."""
+        parts, i = read_name(toks, 2 if first == 'INSERT' and toks[1].up() == 'INTO' else 1)
+        if not parts:
+            return toks
+        cols = self.table_types(parts[-1])
+        types = {c.lower(): t for c, t, _ in cols}
         if first == 'INSERT':
-            i = 2 if len(toks) > 1 and toks[1].up() == 'INTO' else 1
-            parts, i = read_name(toks, i)
-            if not parts:
-                return toks
-            types = {c.lower(): t for c, t, _ in self.table_types(parts[-1])}
+            names = [c for c, _, ident in cols if not ident]
             if i < len(toks) and is_op(toks[i], '('):
                 j = match_paren(toks, i)
-                cols = [c[-1].t for c in split_top(toks[i + 1:j]) if c]
-                i = j + 1
-            else:
-                cols = [c for c, _, ident in self.table_types(parts[-1]) if not ident]
-            out = toks[:i]
-            returning = []
-            if i < len(toks) and toks[i].up() == 'OUTPUT':
-                k = i + 1
-                while k < len(toks) and toks[k].up() not in ('VALUES', 'SELECT', 'DEFAULT'):
-                    k += 1
-                returning = [t for x, t in enumerate(toks[i + 1:k], i + 1)
-                             if not (t.up() == 'INSERTED' or (is_op(t, '.') and toks[x - 1].up() == 'INSERTED'))]
-                i = k
-            if i < len(toks) and toks[i].up() == 'VALUES':
-                out.append(toks[i])
-                i += 1
-                while i < len(toks) and is_op(toks[i], '('):
-                    j = match_paren(toks, i)
-                    vals = split_top(toks[i + 1:j])
-                    out.append(Tok('op', '('))
-                    for x, v in enumerate(vals):
-                        if x:
-                            out.append(Tok('op', ','))
-                        t = types.get(cols[x].lower()) if x < len(cols) else None
-                        out.extend(wrap(v, t))
-                    out.append(Tok('op', ')'))
-                    i = j + 1
-                    if i < len(toks) and is_op(toks[i], ','):
-                        out.append(toks[i])
-                        i += 1
-            out.extend(toks[i:])
-            if returning:
-                out += [Tok('id', 'RETURNING')] + returning
-            return out
-        if first == 'UPDATE':
-            parts, i = read_name(toks, 1)
-            if i >= len(toks) or toks[i].up() != 'SET' or not parts:
+                names, i = [c[-1].t for c in split_top(toks[i + 1:j]) if c], j + 1
+            if i >= len(toks) or toks[i].up() != 'VALUES':
                 return toks
-            types = {c.lower(): t for c, t, _ in self.table_types(parts[-1])}
-            end, depth = i + 1, 0
-            while end < len(toks):
-                if is_op(toks[end], '('):
-                    depth += 1
-                elif is_op(toks[end], ')'):
-                    depth -= 1
-                elif depth == 0 and toks[end].up() in ('WHERE', 'FROM', 'OUTPUT', 'OPTION'):
-                    break
-                end += 1
-            out = toks[:i + 1]
-            for x, a in enumerate(split_top(toks[i + 1:end])):
-                if x:
-                    out.append(Tok('op', ','))
-                eq = next((k for k, t in enumerate(a) if is_op(t, '=')), None)
-                if eq is None:
-                    out.extend(a)
-                    continue
-                out.extend(a[:eq + 1] + wrap(a[eq + 1:], types.get(a[eq - 1].t.lower())))
-            return out + toks[end:]
-        return toks
+            out, i = toks[:i + 1], i + 1
+            while i < len(toks) and is_op(toks[i], '('):
+                j = match_paren(toks, i)
+                vals = [wrap(v, types.get(names[x].lower()) if x < len(names) else None)
+                        for x, v in enumerate(split_top(toks[i + 1:j]))]
+                out += [Tok('op', '(')] + sum([([Tok('op', ',')] if x else []) + v for x, v in enumerate(vals)], []) + \
+                    [Tok('op', ')')]
+                i = j + 1
+                if i < len(toks) and is_op(toks[i], ','):
+                    out.append(toks[i])
+                    i += 1
+            return out + toks[i:]
+        if i >= len(toks) or toks[i].up() != 'SET':
+            return toks
+        end, depth = i + 1, 0
+        while end < len(toks) and not (depth == 0 and toks[end].up() in ('WHERE', 'FROM', 'OUTPUT', 'OPTION')):
+            depth += is_op(toks[end], '(') - is_op(toks[end], ')')
+            end += 1
+        out = toks[:i + 1]
+        for x, a in enumerate(split_top(toks[i + 1:end])):
+            eq = next((k for k, t in enumerate(a) if is_op(t, '=')), None)
+            out += ([Tok('op', ',')] if x else []) + \
+                (a if not eq else a[:eq + 1] + wrap(a[eq + 1:], types.get(a[eq - 1].t.lower())))
+        return out + toks[end:]
 
     def run(self, sql, params):
         _tls.err = None
         try:
             return self.con.execute(sql, params)
-        except sqlite3.Error as e:
+        except (sqlite3.Error, sqlite3.Warning) as e:
             raise map_error(e, sql)
-        except sqlite3.Warning as e:
-            raise SqlError(102, 'The stand-in ran more than one statement: %s' % e)
 
     def dml(self, first, toks, params):
         if first in ('INSERT', 'UPDATE'):
@@ -1369,82 +1004,73 @@ class Session:
         if first == 'DELETE' and len(toks) > 1 and toks[1].up() != 'FROM':
             toks = toks[:1] + [Tok('id', 'FROM')] + toks[1:]
         ctx = new_ctx()
-        aliases = select_aliases(toks) if first == 'SELECT' else {}
+        aliases = {a: self.tr(body, new_ctx()) for a, body in select_aliases(toks).items()}
         sql = self.tr(toks, ctx)
         for v in ctx['virtual']:
             self.refresh_virtual(v)
-        missing = [p for p in ctx['params'] if p not in params]
+        missing = sorted(p for p in ctx['params'] if p not in params)
         if missing:
             raise SqlError(137, 'Must declare the scalar variable "@%s".' % missing[0])
         if self.fmtonly and first != 'SELECT':
             return None
         cur = self.run(sql, {'p_' + k: v for k, v in params.items() if k in ctx['params']})
         rows = cur.fetchall() if cur.description else None
-        count = len(rows) if rows is not None and first == 'SELECT' else cur.rowcount
-        if first == 'INSERT':
-            target = read_name(toks, 2 if toks[1].up() == 'INTO' else 1)[0][-1]
-            if any(ident for _, _, ident in self.table_types(target)) and cur.lastrowid:
-                self.scope_identity = cur.lastrowid
-            if rows is not None:
-                count = len(rows)
-        self.rowcount = count if count is not None and count >= 0 else 0
-        if cur.description is None:
-            return Result(curcmd=CURCMD[first], count=max(count, 0)) if first in CURCMD else Result()
-        cols = self.result_types(cur.description, rows, ctx, aliases)
-        return Result(cols=cols, rows=[] if self.fmtonly else rows, curcmd=CURCMD.get(first, 0xc1), count=len(rows))
+        target = first == 'INSERT' and read_name(toks, 2 if toks[1].up() == 'INTO' else 1)[0]
+        if target and cur.lastrowid and any(ident for _, _, ident in self.table_types(target[-1])):
+            self.scope_identity = cur.lastrowid
+        self.rowcount = len(rows) if rows is not None else max(cur.rowcount, 0)
+        if rows is None:
+            return Result(curcmd=CURCMD[first], count=self.rowcount) if first in CURCMD else Result()
+        return Result(cols=self.result_types(cur.description, rows, ctx, aliases), rows=[] if self.fmtonly else rows,
+                      curcmd=CURCMD.get(first, 0xc1), count=len(rows))
 
     def result_types(self, desc, rows, ctx, aliases):
+        """TDS types of the result columns: declared types of the tables named, else from the expression."""
         known = {t.lower(): t for t in self.tables()}
         lookup = {}
         for name in reversed(list(ctx['virtual']) + [known[n.lower()] for n in ctx['names'] if n.lower() in known]):
-            for c, ty, _ in self.table_types(name):
-                lookup[c.lower()] = ty
+            lookup.update((c.lower(), ty) for c, ty, _ in self.table_types(name))
         cols = []
         for x, d in enumerate(desc):
-            name = d[0] or ''
-            key = re.sub(r'\s+', '', name.lower())
-            ty = lookup.get(aliases.get(name.lower(), name).lower().strip('"'))
-            vals = [r[x] for r in rows]
-            if ty is None:
-                m = re.match(r'^(min|max)\("?(\w+)"?\)$', key)
-                if key.startswith('count_big('):
-                    ty = ('bigint',)
-                elif key.startswith('count('):
-                    ty = ('int',)
-                elif '__scope_identity(' in key:
-                    ty = ('numeric', None, 38, 0)
-                elif key.startswith('(__to_date(') or key.startswith('__to_date('):
-                    ty = ('date',)
-                elif re.match(r'^\(?__(to_datetime|getdate|getutcdate)\(', key):
-                    ty = ('datetime',)
-                elif key.startswith('__dateadd('):
-                    ty = ('date',) if all(v is None or len(str(v)) == 10 for v in vals) else ('datetime',)
-                elif m and m.group(2) in lookup:
-                    ty = lookup[m.group(2)]
-                else:
-                    ty = infer(vals)
+            name, vals = d[0] or '', [r[x] for r in rows]
+            key = re.sub(r'\s+', '', aliases.get(name.lower(), name).lower())
+            ty = lookup.get(key.split('.')[-1].strip('"'))
+            m = re.match(r'^(min|max)\("?(\w+)"?\)$', key)
+            if ty is not None:
+                pass
+            elif key.startswith('count('):
+                ty = ('int',)
+            elif key.startswith('count_big('):
+                ty = ('bigint',)
+            elif '__scope_identity(' in key:
+                ty = ('numeric', None, 38, 0)
+            elif re.match(r'^\(?__to_date\(', key):
+                ty = ('date',)
+            elif re.match(r'^\(?__(to_datetime|getdate|getutcdate)\(', key):
+                ty = ('datetime',)
+            elif key.startswith('__dateadd('):
+                ty = ('date',) if all(v is None or len(str(v)) == 10 for v in vals) else ('datetime',)
+            elif m and m.group(2) in lookup:
+                ty = lookup[m.group(2)]
+            elif name.lower() in lookup and name.lower() in aliases:
+                ty = lookup[name.lower()]
+            else:
+                ty = infer(vals)
             if re.search(r"[()'+*/=<>|]", name) or re.match(r'^[\d.:-]', name):
-                name = ''
-            cols.append((name, norm_type(vtype(tuple(ty)))))
+                name = ''                                          # an expression without a name
+            cols.append((name, norm_type(ty)))
         return cols
 
 
 def wrap(expr, t):
-    if t is None or not (t[0] in DATE_TYPES or t[0] in INT_TYPES or t[0] in NUM_TYPES or t[0] == 'bit'):
-        return expr
-    if len(expr) == 1 and expr[0].up() in ('NULL', 'DEFAULT'):
+    if t is None or not (t[0] in DATE_TYPES or t[0] in INT_TYPES or t[0] in NUM_TYPES or t[0] == 'bit') or \
+            (len(expr) == 1 and expr[0].up() in ('NULL', 'DEFAULT')):
         return expr
     return [Tok('id', '__cv'), Tok('op', '(')] + expr + [Tok('op', ','), Tok('str', "'%s'" % t[0]), Tok('op', ')')]
 
 
-def new_ctx():
-    return {'virtual': set(), 'names': [], 'params': set()}
-
-
 def infer(vals):
     nn = [v for v in vals if v is not None]
-    if not nn:
-        return ('int',)
     if all(isinstance(v, int) for v in nn):
         return ('int',) if all(-2 ** 31 <= v < 2 ** 31 for v in nn) else ('bigint',)
     if all(isinstance(v, (int, float)) for v in nn):
@@ -1455,69 +1081,37 @@ def infer(vals):
 
 
 def select_aliases(toks):
-    """alias -> column for 'SELECT col AS alias' items of the outer select list."""
-    out = {}
+    """alias -> tokens of the item, for 'SELECT expr [AS] alias' items of the outer select list."""
     if not toks or toks[0].up() != 'SELECT':
-        return out
+        return {}
     end, depth = len(toks), 0
     for k, t in enumerate(toks):
-        if is_op(t, '('):
-            depth += 1
-        elif is_op(t, ')'):
-            depth -= 1
-        elif depth == 0 and t.up() == 'FROM':
+        depth += is_op(t, '(') - is_op(t, ')')
+        if depth == 0 and t.up() == 'FROM':
             end = k
             break
+    out = {}
     for item in split_top(toks[1:end]):
-        if len(item) >= 2 and item[-1].k in ('id', 'qid'):
+        if len(item) >= 2 and item[-1].k in ('id', 'qid') and not is_op(item[-2], '.'):
             body = item[:-2] if len(item) >= 3 and item[-2].up() == 'AS' else item[:-1]
-            if body and body[-1].k in ('id', 'qid') and all(t.k in ('id', 'qid') or is_op(t, '.') for t in body):
-                out[item[-1].t.lower()] = body[-1].t
+            if body and (item[-2].up() == 'AS' or body[-1].k in ('id', 'qid') or is_op(body[-1], ')')):
+                out[item[-1].t.lower()] = body
     return out
 
 
-def fix_paging(toks):
-    """TOP n -> LIMIT n at the end of its SELECT; OFFSET .. FETCH -> LIMIT .. OFFSET."""
-    toks = list(toks)
-    i = 0
+def fix_top(toks):
+    """SELECT TOP n ... -> SELECT ... LIMIT n at the end of that SELECT."""
+    toks, i = list(toks), 0
     while i < len(toks):
-        if toks[i].up() == 'SELECT':
-            k = i + 1
-            if k < len(toks) and toks[k].up() in ('DISTINCT', 'ALL'):
-                k += 1
-            if k < len(toks) and toks[k].up() == 'TOP':
-                if is_op(toks[k + 1], '('):
-                    e = match_paren(toks, k + 1)
-                    n = toks[k + 1:e + 1]
-                else:
-                    e, n = k + 1, [toks[k + 1]]
-                end, depth = e + 1, 0
-                while end < len(toks):
-                    if is_op(toks[end], '('):
-                        depth += 1
-                    elif is_op(toks[end], ')'):
-                        if depth == 0:
-                            break
-                        depth -= 1
-                    elif depth == 0 and toks[end].up() in ('UNION', 'EXCEPT', 'INTERSECT'):
-                        break
-                    end += 1
-                toks = toks[:k] + toks[e + 1:end] + [Tok('id', 'LIMIT')] + n + toks[end:]
-        if toks[i].up() == 'OFFSET':
-            k = i + 1
-            while k < len(toks) and toks[k].up() not in ('ROWS', 'ROW'):
-                k += 1
-            off = toks[i + 1:k]
-            lim = [Tok('num', '-1')]
-            e = k + 1
-            if e < len(toks) and toks[e].up() == 'FETCH':
-                f = e + 2
-                g = f
-                while g < len(toks) and toks[g].up() not in ('ROWS', 'ROW'):
-                    g += 1
-                lim = toks[f:g]
-                e = g + 2
-            toks = toks[:i] + [Tok('id', 'LIMIT')] + lim + [Tok('id', 'OFFSET')] + off + toks[e:]
+        k = i + 1 + (i + 1 < len(toks) and toks[i + 1].up() in ('DISTINCT', 'ALL'))
+        if toks[i].up() == 'SELECT' and k + 1 < len(toks) and toks[k].up() == 'TOP':
+            e = match_paren(toks, k + 1) if is_op(toks[k + 1], '(') else k + 1
+            end, depth = e + 1, 0
+            while end < len(toks) and not (depth == 0 and (is_op(toks[end], ')') or
+                                                           toks[end].up() in ('UNION', 'EXCEPT', 'INTERSECT'))):
+                depth += is_op(toks[end], '(') - is_op(toks[end], ')')
+                end += 1
+            toks = toks[:k] + toks[e + 1:end] + [Tok('id', 'LIMIT')] + toks[k + 1:e + 1] + toks[end:]
         i += 1
     return toks
 
@@ -1525,8 +1119,6 @@ def fix_paging(toks):
 def join_sql(parts):
     out = ''
     for p in parts:
-        if not p:
-            continue
         if out and not (p[0] in ',).' or out[-1] in '(.' or (p == '(' and (out[-1].isalnum() or out[-1] in '_"'))):
             out += ' '
         out += p
@@ -1534,33 +1126,24 @@ def join_sql(parts):
 
 
 def map_error(e, sql):
-    msg = str(e)
-    fe = getattr(_tls, 'err', None)
+    """sqlite3 error -> SqlError with the number SQL Server would give."""
+    msg, fe = str(e), getattr(_tls, 'err', None)
     if fe is not None:
         _tls.err = None
         return fe
-    m = re.search(r'no such table: (?:\w+\.)?(\S+)', msg)
-    if m:
-        return SqlError(208, "Invalid object name '%s'." % m.group(1))
-    m = re.search(r'no such column: (\S+)', msg) or re.search(r'has no column named (\S+)', msg)
-    if m:
-        return SqlError(207, "Invalid column name '%s'." % m.group(1).split('.')[-1])
-    m = re.search(r'NOT NULL constraint failed: (\w+)\.(\w+)', msg)
-    if m:
-        return SqlError(515, "Cannot insert the value NULL into column '%s', table '%s'; column does not allow "
-                             "nulls. INSERT fails." % (m.group(2), m.group(1)))
-    if 'UNIQUE constraint failed' in msg:
-        return SqlError(2627, 'Violation of PRIMARY KEY or UNIQUE constraint. Cannot insert duplicate key. (%s)' % msg)
-    m = re.search(r'near "([^"]*)": syntax error', msg)
-    if m:
-        return SqlError(102, "Incorrect syntax near '%s'." % m.group(1))
-    m = re.search(r'You did not supply a value for binding parameter :p_(\w+)', msg)
-    if m:
-        return SqlError(137, 'Must declare the scalar variable "@%s".' % m.group(1))
-    if 'already exists' in msg:
-        return SqlError(2714, 'There is already an object with that name in the database. (%s)' % msg)
-    if 'duplicate column name' in msg:
-        return SqlError(2705, 'Column names in each table must be unique. (%s)' % msg)
+    for rx, num, text in (
+            (r'no such table: (?:\w+\.)?(\S+)', 208, "Invalid object name '%s'."),
+            (r'(?:no such column: |has no column named )(?:\w+\.)?(\S+)', 207, "Invalid column name '%s'."),
+            (r'NOT NULL constraint failed: \w+\.(\w+)', 515, "Cannot insert the value NULL into column '%s'; column "
+                                                              "does not allow nulls. INSERT fails."),
+            (r'UNIQUE constraint failed: (.*)', 2627, 'Violation of PRIMARY KEY or UNIQUE constraint. Cannot insert '
+                                                       'duplicate key (%s).'),
+            (r'near "([^"]*)": syntax error', 102, "Incorrect syntax near '%s'."),
+            (r'binding parameter :p_(\w+)', 137, 'Must declare the scalar variable "@%s".'),
+            (r'no such function: (\w+)', 195, "'%s' is not a recognized built-in function name.")):
+        m = re.search(rx, msg)
+        if m:
+            return SqlError(num, text % m.group(1))
     log('sqlite error:', msg, '| sql:', sql)
     return SqlError(50000, 'SQL Server stand-in: %s' % msg)
 
@@ -1568,9 +1151,7 @@ def map_error(e, sql):
 # ---------------------------------------------------------------- the TDS connection
 class Connection(socketserver.BaseRequestHandler):
     def setup(self):
-        self.sess = Session()
-        self.packet_size = 4096
-        self.pkt_id = 1
+        self.sess, self.packet_size, self.pkt_id = Session(), 4096, 1
 
     def recv_exact(self, n):
         buf = bytearray()
@@ -1582,50 +1163,51 @@ class Connection(socketserver.BaseRequestHandler):
         return bytes(buf)
 
     def read_message(self):
-        payload, first_status, typ = bytearray(), None, None
+        payload, first_status = bytearray(), None
         while True:
-            typ, status, length = struct.unpack('>BBH', self.recv_exact(4))
-            self.recv_exact(4)
+            typ, status, length = struct.unpack('>BBH4x', self.recv_exact(8))
             payload += self.recv_exact(length - 8)
-            if first_status is None:
-                first_status = status
+            first_status = status if first_status is None else first_status
             if status & 1 or typ == 6:
                 return typ, first_status, bytes(payload)
 
-    def send(self, data, typ=4):
+    def send(self, data):
         size = self.packet_size - 8
         chunks = [data[i:i + size] for i in range(0, len(data), size)] or [b'']
         for x, c in enumerate(chunks):
-            hdr = struct.pack('>BBHHBB', typ, 1 if x == len(chunks) - 1 else 0, len(c) + 8, self.sess.spid,
-                              self.pkt_id, 0)
+            self.request.sendall(struct.pack('>BBHHBB', 4, int(x == len(chunks) - 1), len(c) + 8, self.sess.spid,
+                                             self.pkt_id, 0) + c)
             self.pkt_id = (self.pkt_id + 1) % 256
-            self.request.sendall(hdr + c)
 
     def handle(self):
         try:
             while True:
                 typ, status, payload = self.read_message()
-                if status & 0x18 and self.sess.con is not None:
-                    self.reset(status & 0x10)
+                if status & 0x18 and self.sess.con is not None:     # reset connection (pooled reuse)
+                    if not status & 0x10 and self.sess.con.in_transaction:
+                        self.sess.con.execute('ROLLBACK')
+                    self.sess.fmtonly = False
+                    if self.sess.db != self.sess.login_db:
+                        self.sess.use(self.sess.login_db)
                 if typ == 0x12:
                     self.send(prelogin_reply())
                 elif typ == 0x10:
                     if not self.login(payload):
                         return
                 elif typ == 0x01:
-                    p = struct.unpack_from('<I', payload, 0)[0] if len(payload) >= 4 else 0
-                    self.send(self.batch(payload[p:].decode('utf-16-le', 'replace'), {}, False))
+                    sql = payload[struct.unpack_from('<I', payload)[0]:].decode('utf-16-le', 'replace')
+                    self.send(self.batch(sql, {}, False))
                 elif typ == 0x03:
                     self.send(self.rpc(payload))
                 elif typ == 0x0e:
                     self.send(self.tm(payload))
-                elif typ == 0x06:
+                elif typ == 0x06:                                    # attention: acknowledge
                     self.send(done_token(0xfd, 0x20, 0, 0))
                 else:
                     log('unsupported packet type 0x%02x' % typ)
                     self.send(msg_token(0xaa, 4002, 'The incoming tabular data stream (TDS) protocol stream is '
                                                     'incorrect.', 20) + done_token(0xfd, 2, 0, 0))
-        except (EOFError, ConnectionError, OSError):
+        except (EOFError, OSError):
             pass
         except Exception:
             traceback.print_exc()
@@ -1633,22 +1215,13 @@ class Connection(socketserver.BaseRequestHandler):
         finally:
             self.sess.close()
 
-    def reset(self, keep_tran):
-        s = self.sess
-        if not keep_tran and s.con.in_transaction:
-            s.con.execute('ROLLBACK')
-        s.fmtonly = False
-        if s.db != s.login_db:
-            s.use(s.login_db)
-
     def login(self, p):
         self.packet_size = max(512, min(32767, struct.unpack_from('<I', p, 8)[0] or 4096))
 
         def field(off):
             o, n = struct.unpack_from('<HH', p, off)
             return p[o:o + n * 2].decode('utf-16-le', 'replace')
-        user, app, dbname = field(40), field(48), field(68)
-        dbname = dbname or 'master'
+        user, app, dbname = field(40), field(48), field(68) or 'master'
         try:
             pre = self.sess.use(dbname)
         except SqlError:
@@ -1658,173 +1231,145 @@ class Connection(socketserver.BaseRequestHandler):
                       msg_token(0xaa, 18456, "Login failed for user '%s'." % user, 14) + done_token(0xfd, 2, 0, 0))
             return False
         self.sess.login_db = self.sess.db
-        prog = b_varchar('Microsoft SQL Server')
-        ack = b'\x01\x74\x00\x00\x04' + prog + bytes([15, 0, 0x07, 0xd0])
-        out = pre + envchange(7, COLLATION, b'') + envchange(2, 'us_english', '') + \
-            msg_token(0xab, 5703, 'Changed language setting to us_english.', 0) + \
-            b'\xad' + struct.pack('<H', len(ack)) + ack + \
-            envchange(4, str(self.packet_size), '4096') + done_token(0xfd, 0, 0, 0)
-        self.send(out)
+        ack = b'\x01\x74\x00\x00\x04' + b_varchar('Microsoft SQL Server') + bytes([15, 0, 0x07, 0xd0])
+        self.send(pre + envchange(7, COLLATION, b'') + envchange(2, 'us_english', '') +
+                  msg_token(0xab, 5703, 'Changed language setting to us_english.', 0) +
+                  b'\xad' + struct.pack('<H', len(ack)) + ack + envchange(4, str(self.packet_size), '4096') +
+                  done_token(0xfd, 0, 0, 0))
         log('login', user or '?', 'to', self.sess.db, 'spid', self.sess.spid, app)
         return True
 
     def batch(self, sql, params, rpc):
-        out = bytearray()
+        """Run a batch (or the statement of sp_executesql when rpc) -> the reply's tokens."""
         try:
-            results = self.sess.execute(sql, params)
-            error = None
+            results, error = self.sess.execute(sql, params), None
         except SqlError as e:
             results, error = e.partial, e
         except Exception as e:
             traceback.print_exc()
             results, error = [], SqlError(50000, 'SQL Server stand-in internal error: %s' % e)
-        dones = [r for r in results if r.done or r.cols is not None]
-        last = dones[-1] if dones else None
-        for r in results:
+        out = bytearray()
+        for x, r in enumerate(results):
             out += r.pre
             if r.cols is not None:
                 out += result_tokens(r.cols, r.rows)
-            if r.done or r.cols is not None:
-                more = 1 if (r is not last or rpc or error) else 0
-                status = more | (0x10 if r.count is not None else 0)
-                out += done_token(0xff if rpc else 0xfd, status, r.curcmd, r.count)
+            more = x < len(results) - 1 or rpc or error is not None
+            out += done_token(0xff if rpc else 0xfd, int(more) | (0x10 if r.count is not None else 0), r.curcmd, r.count)
         if error is not None:
-            if error.number != 50000:
-                log('error %d: %s | %s' % (error.number, error.msg, sql.strip()[:200].replace('\n', ' ')))
+            log('error %d: %s | %s' % (error.number, error.msg, ' '.join(sql.split())[:200]))
             out += msg_token(0xaa, error.number, error.msg, error.cls, error.state)
             if not rpc:
                 out += done_token(0xfd, 2, 0, 0)
-        elif not rpc and last is None:
+        elif not rpc and not results:
             out += done_token(0xfd, 0, 0, 0)
         if rpc:
-            out += b'\x79' + struct.pack('<i', 0 if error is None else -6)
-            out += done_token(0xfe, 2 if error else 0, 0xe0, 0)
+            out += b'\x79' + struct.pack('<i', 0 if error is None else -6) + done_token(0xfe, 2 if error else 0, 0xe0, 0)
         return bytes(out)
 
     def rpc(self, b):
-        p = struct.unpack_from('<I', b, 0)[0]
-        n = struct.unpack_from('<H', b, p)[0]
-        p += 2
+        """RPC request: sp_executesql (by id 10 or by name) with its typed parameters."""
+        p = struct.unpack_from('<I', b)[0]
+        n, p = struct.unpack_from('<H', b, p)[0], p + 2
         if n == 0xffff:
-            pid = struct.unpack_from('<H', b, p)[0]
-            p += 2
-            name = {10: 'sp_executesql', 1: 'sp_cursor', 11: 'sp_prepare', 12: 'sp_execute',
-                    13: 'sp_prepexec'}.get(pid, 'procedure %d' % pid)
+            pid, p = struct.unpack_from('<H', b, p)[0], p + 2
+            name = {10: 'sp_executesql'}.get(pid, 'procedure id %d' % pid)
         else:
-            name = b[p:p + n * 2].decode('utf-16-le')
-            p += n * 2
+            name, p = b[p:p + n * 2].decode('utf-16-le'), p + n * 2
         p += 2
+        params = []
         try:
-            params = []
             while p < len(b) and b[p] not in (0x80, 0xff, 0xfe):
-                ln = b[p]
-                pname = b[p + 1:p + 1 + ln * 2].decode('utf-16-le')
-                p += 1 + ln * 2 + 1
-                ti, p = read_typeinfo(b, p)
-                val, p = read_value(b, p, ti)
+                pname, val, p = read_param(b, p)
                 params.append((pname, val))
         except SqlError as e:
             return msg_token(0xaa, e.number, e.msg, e.cls) + done_token(0xfe, 2, 0, 0)
-        if name.lower() in ('sp_reset_connection', 'sys.sp_reset_connection'):
-            return b'\x79\x00\x00\x00\x00' + done_token(0xfe, 0, 0, 0)
-        if name.lower() not in ('sp_executesql', 'sys.sp_executesql'):
+        if name.lower().split('.')[-1] == 'sp_reset_connection':
+            return b'\x79\0\0\0\0' + done_token(0xfe, 0, 0, 0)
+        if name.lower().split('.')[-1] != 'sp_executesql':
             return msg_token(0xaa, 2812, "Could not find stored procedure '%s'." % name, 16) + done_token(0xfe, 2, 0, 0)
-        stmt = params[0][1] if params else ''
         decl = re.findall(r'@[\w#$@]+', params[1][1] or '') if len(params) > 1 else []
         values = {}
         for x, (pname, val) in enumerate(params[2:]):
-            pname = pname or (decl[x] if x < len(decl) else '@p%d' % x)
-            values[pname.lstrip('@').lower()] = val
-        return self.batch(stmt or '', values, True)
+            values[(pname or (decl[x] if x < len(decl) else '@p%d' % x)).lstrip('@').lower()] = val
+        return self.batch(params[0][1] or '' if params else '', values, True)
 
     def tm(self, b):
-        p = struct.unpack_from('<I', b, 0)[0]
-        req = struct.unpack_from('<H', b, p)[0]
+        """Transaction manager request: begin / commit / rollback / save."""
+        req = struct.unpack_from('<H', b, struct.unpack_from('<I', b)[0])[0]
         what = {5: 'BEGIN', 7: 'COMMIT', 8: 'ROLLBACK', 9: 'SAVE'}.get(req)
         try:
-            pre = self.sess.tran(what) if what else b''
+            return (self.sess.tran(what) if what else b'') + done_token(0xfd, 0, 0, 0)
         except sqlite3.Error as e:
             return msg_token(0xaa, 3902, str(e), 16) + done_token(0xfd, 2, 0, 0)
-        return pre + done_token(0xfd, 0, 0, 0)
 
 
 def prelogin_reply():
+    """VERSION 15.0.2000, ENCRYPTION = ENCRYPT_NOT_SUP, INSTOPT ok, MARS off."""
     opts = [(0, bytes([15, 0, 0x07, 0xd0, 0, 0])), (1, b'\x02'), (2, b'\x00'), (4, b'\x00')]
-    head, body, off = bytearray(), bytearray(), len(opts) * 5 + 1
+    head, body = bytearray(), bytearray()
     for tok, data in opts:
-        head += struct.pack('>BHH', tok, off + len(body), len(data))
+        head += struct.pack('>BHH', tok, len(opts) * 5 + 1 + len(body), len(data))
         body += data
     return bytes(head) + b'\xff' + bytes(body)
 
 
 class TcpServer(socketserver.ThreadingTCPServer):
-    allow_reuse_address = True
-    daemon_threads = True
+    allow_reuse_address = daemon_threads = True
 
 
 def browser(sock):
-    """SQL Server Browser (SSRP): tells clients the TCP port of instance DORRITRA."""
+    """SQL Server Browser (SSRP): CLNT_BCAST_EX / CLNT_UCAST_EX / CLNT_UCAST_INST get the instance's TCP port."""
     while True:
         try:
             data, addr = sock.recvfrom(4096)
         except OSError:
-            return
-        if not data:
             continue
         inst = data[1:].split(b'\x00')[0].decode('ascii', 'ignore')
-        if data[0] in (2, 3) or (data[0] == 4 and inst.upper() == INSTANCE):
+        if data and (data[0] in (2, 3) or (data[0] == 4 and inst.upper() == INSTANCE)):
             msg = ('ServerName;%s;InstanceName;%s;IsClustered;No;Version;15.0.2000.5;tcp;%d;;'
                    % (SERVER_NAME, INSTANCE, TCP_PORT)).encode('ascii')
             sock.sendto(b'\x05' + struct.pack('<H', len(msg)) + msg, addr)
 
 
 def split_go(text):
-    batch, out = [], []
-    for line in text.splitlines():
-        if line.strip().upper() == 'GO':
-            out.append('\n'.join(batch))
-            batch = []
-        else:
-            batch.append(line)
-    out.append('\n'.join(batch))
-    return [b for b in out if b.strip()]
+    """A script -> its batches, split on lines that are just GO."""
+    batches = re.split(r'(?im)^[ \t]*GO[ \t]*\r?$', text)
+    return [b for b in batches if b.strip()]
 
 
 def bootstrap():
-    script = os.path.normpath(os.path.join(HERE, '..', '..', 'src', 'CreateDatabase.txt'))
-    seed = os.path.join(HERE, 'seed.sql')
+    """First start: MINONIA1 as a DBA makes it (CREATE DATABASE, then the script), then the seed."""
     s = Session()
     try:
         s.use('master')
         s.execute('CREATE DATABASE [MINONIA1]')
-        for path in (script, seed):
-            if not os.path.exists(path):
-                log('missing', path)
-                continue
-            if path == seed:
-                s.use('MINONIA1')
+        for path in (os.path.join(HERE, '..', '..', 'src', 'CreateDatabase.txt'), os.path.join(HERE, 'seed.sql')):
+            path = os.path.normpath(path)
             with open(path, encoding='utf-8-sig') as f:
                 for b in split_go(f.read()):
                     s.execute(b)
             log('ran', path)
+    except Exception:
+        for f in glob.glob(os.path.join(DATA_DIR, '*.db')):      # no half-made catalog on the next start
+            os.remove(f)
+        raise
     finally:
         s.close()
 
 
 def main():
     global DATA_DIR
-    ap = argparse.ArgumentParser(description='SQL Server stand-in (TDS 7.4 on SQLite)')
-    ap.add_argument('--data', default=DATA_DIR, help='folder of the catalogs (one SQLite file each)')
+    ap = argparse.ArgumentParser(description='SQL Server stand-in (TDS 7.4 over TCP, T-SQL run by SQLite)')
+    ap.add_argument('--data', default=DATA_DIR, help='folder of the catalogs, one SQLite file each')
     DATA_DIR = os.path.abspath(ap.parse_args().data)
     os.makedirs(DATA_DIR, exist_ok=True)
     if not catalogs():
         bootstrap()
     udp = socket.socket(socket.AF_INET, socket.SOCK_DGRAM)
-    udp.setsockopt(socket.SOL_SOCKET, socket.SO_REUSEADDR, 1)
     udp.bind((HOST, UDP_PORT))
     threading.Thread(target=browser, args=(udp,), daemon=True).start()
     server = TcpServer((HOST, TCP_PORT), Connection)
-    log('listening on tcp %s:%d (instance %s, browser udp %d), data %s, catalogs %s'
+    log('listening on tcp %s:%d, instance %s (browser on udp %d), data %s, catalogs %s'
         % (HOST, TCP_PORT, INSTANCE, UDP_PORT, DATA_DIR, ', '.join(catalogs())))
     try:
         server.serve_forever()
