@@ -33,6 +33,7 @@ Friend Module TestProgram
     ''' <summary>Logs in as Admin unless the main window is already open, and waits for its load.</summary>
     Friend Sub EnsureMainWindow()
         If Ui(Function() Application.OpenForms.OfType(Of FrmIMDataMGR)().Any(Function(f) f.Visible)) Then Return
+        SessionData.LicStatus = Nothing
         LogIn("Admin", "Admin")
         WaitFor(Function() SessionData.LicStatus = "False")
     End Sub
