@@ -10,7 +10,7 @@ bash stubs/up.sh --fresh
 out=tests/bin/Debug/net48
 rm -f "$out"/DataBackup/*.bak "$out"/colset.json
 set +e
-(cd "$out" && xvfb-run -a -s "-screen 0 1400x900x24" mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@")
+(cd "$out" && timeout 1500 xvfb-run -a -s "-screen 0 1400x900x24" mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@")
 rc=$?
 set -e
 python3 - "$out/results.xml" <<'PY'
