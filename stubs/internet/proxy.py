@@ -26,10 +26,12 @@ def openssl(*args):
 
 
 def make_ca():
+    # Each CA gets its own name: Mono's store files a CA by its name's hash, so a CA made anew
+    # under an old name would not replace the trusted one.
     key, pem = os.path.join(DATA, "ca.key"), os.path.join(DATA, "ca.pem")
     if not (os.path.exists(key) and os.path.exists(pem)):
         openssl("req", "-x509", "-newkey", "rsa:2048", "-nodes", "-sha256", "-days", "3650",
-                "-keyout", key, "-out", pem, "-subj", "/O=DorriTra stand-ins/CN=DorriTra Stub Internet CA",
+                "-keyout", key, "-out", pem, "-subj", "/O=DorriTra stand-ins/CN=DorriTra Stub Internet CA " + os.urandom(4).hex(),
                 "-addext", "basicConstraints=critical,CA:TRUE",
                 "-addext", "keyUsage=critical,keyCertSign,cRLSign")
         print("made CA", pem, flush=True)
