@@ -55,4 +55,14 @@ Public Class StartupTests
         Assert.False(Ui(Function() Forms.FrmIMDataMGR.Visible))
         Assert.True(Ui(Function() Forms.FrmStartup2.Visible))
     End Sub
+
+    <Fact>
+    Public Sub CloseLabelClosesTheStartForm()
+        StartProgram()
+        Ui(Sub()
+               Forms.FrmStartup2.Show()
+               Raise(Forms.FrmStartup2, "LblCloseStartForm_Click")
+           End Sub)
+        Assert.False(Ui(Function() Application.OpenForms.OfType(Of FrmStartup)().Any()))
+    End Sub
 End Class

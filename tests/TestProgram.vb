@@ -33,6 +33,8 @@ Friend Module TestProgram
     ''' <summary>Logs in as Admin unless the main window is already open, and waits for its load.</summary>
     Friend Sub EnsureMainWindow()
         If Ui(Function() Application.OpenForms.OfType(Of FrmIMDataMGR)().Any(Function(f) f.Visible)) Then Return
+        ' A hidden main window would show again without its load: a new one is opened.
+        Ui(Sub() Application.OpenForms.OfType(Of FrmIMDataMGR)().ToList().ForEach(Sub(f) f.Close()))
         SessionData.LicStatus = Nothing
         LogIn("Admin", "Admin")
         WaitFor(Function() SessionData.LicStatus = "False")
