@@ -192,6 +192,8 @@ Public Class FrmIMDataMGR
         Await DownloadLeadsAsync()
         SaveDownloadedLeads()
         If CBool(My.Settings.AutoMailEnabled) Then
+            ' A refused save leaves the downloaded rows in the grid; the mail goes to the saved leads.
+            BtnLoadData.PerformClick()
             Dim settings As DataTable = Await CacheSettingsAsync()
             If settings IsNot Nothing Then
                 Await FrmSendMail.SendBulkMailAsync(settings.Rows(cacheSettingsTableRowIndex)("AutoMailPath").ToString())

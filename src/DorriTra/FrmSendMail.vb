@@ -263,7 +263,9 @@ Public Class FrmSendMail
                         For Each f As String In row("AttchPath").ToString().Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
                             mail.Attachments.Add(New Attachment(Trim(f)))
                         Next
-                        Await smtp.SendMailAsync(mail)
+                        ' Mono's SendMailAsync refuses the next mail on the same client while the
+                        ' last one's completion is still being raised; Send on a worker does not.
+                        Await Task.Run(Sub() smtp.Send(mail))
                     End Using
                     Using command As New SqlCommand("Update LDetails Set Status=@LeadStatus, Remark1=@Remark1, ReminderDate=@ReminderDate, MailSent=1 Where QID=@QID", connection)
                         command.Parameters.AddWithValue("@LeadStatus", "Details Sent")
