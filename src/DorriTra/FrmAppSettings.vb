@@ -319,7 +319,6 @@ Public Class FrmAppSettings
 
         cacheTableSQL = Await CacheSettingsAsync()
         LblLicenseDate.Text = cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("LicDate").ToString
-        HideUnhideComponents()
 
         Dim dbConnect As String = ConnectionString
         If Not cacheTableSQL Is Nothing AndAlso cacheTableSQL.Rows.Count > 0 Then
@@ -346,6 +345,7 @@ Public Class FrmAppSettings
                 MKDB1Connection.Close()
             End Try
         End If
+        HideUnhideComponents()
 
         Dim filePath As String = Path.Combine(Application.StartupPath, "DBSettings.txt")
         If File.Exists(filePath) Then
