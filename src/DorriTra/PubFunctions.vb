@@ -657,7 +657,7 @@ L1:
                         Dim dataDirectory As String = AppDomain.CurrentDomain.BaseDirectory
                         Dim updatedConnectionString As String = GlobalVariables.ConnectionString
                         updatedConnectionString = updatedConnectionString.Replace("|DataDirectory|", dataDirectory)
-                        updatedConnectionString = updatedConnectionString.Replace("MINONIA1", updatedDatabaseNameValue)
+                        updatedConnectionString = updatedConnectionString.Replace("MINONIA" & (counter - 1), updatedDatabaseNameValue)
                         GlobalVariables.ConnectionString = updatedConnectionString
                     End While
                 End Using
