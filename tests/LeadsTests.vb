@@ -116,31 +116,25 @@ Public Class LeadsTests
         Assert.Equal(maxSrNo + 1, CInt(Scalar("SELECT SrNo FROM LDetails WHERE QID = '2900000103'")))
 
         Download(twoDaysAgo, Today)
-        Ui(Sub()
-               ' The company's apostrophe would stop the save: the seller corrects it first.
-               Dim desai As DataGridViewRow = Main.ADGV2.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(1).Value) = "2900000102")
-               desai.Cells(5).Value = "Desai Exports"
-               Raise(Main, "BtnSaveData_Click")
-           End Sub)
-        Dim saved As DataTable = Query("SELECT QID, SrNo, LeadDate, CompName FROM LDetails WHERE QID LIKE '29000001%' ORDER BY SrNo")
+        Ui(Sub() Raise(Main, "BtnSaveData_Click"))
+        Dim saved As DataTable = Query("SELECT QID, SrNo, LeadDate FROM LDetails WHERE QID LIKE '29000001%' ORDER BY SrNo")
         Assert.Equal({"2900000103", "2900000102", "2900000101"}, saved.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("QID"))))
         Assert.Equal({maxSrNo + 1, maxSrNo + 2, maxSrNo + 3}, saved.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("SrNo"))))
         Assert.Equal(Today.AddDays(-1), CDate(saved.Rows(1)("LeadDate")))
-        Assert.Equal("Desai Exports", CStr(saved.Rows(1)("CompName")))
         Assert.Equal("SrNo", Header(2))
         Assert.Equal({"2900000103", "2900000102", "2900000101"}, Column(1).Where(Function(q) q.StartsWith("29000001")))
     End Sub
 
     <Fact>
-    Public Sub SpecialCharacterStopsTheSave()
+    Public Sub SpecialCharacterIsWarnedOfAndTheLeadsAreSaved()
         EnsureMainWindow()
         ForgetApiLeads()
         Download(Today.AddDays(-1), Today)
         TakeMessages()
         Ui(Sub() Raise(Main, "BtnSaveData_Click"))
         Assert.Equal({"Special characters found in row 1, column Company: Desai's Exports"}, TakeMessages())
-        Assert.Equal(0, SavedApiLeads())
-        Assert.Equal("Serial", Header(2))
+        Assert.Equal(2, SavedApiLeads())
+        Assert.Equal("Desai's Exports", CStr(Scalar("SELECT CompName FROM LDetails WHERE QID = '2900000102'")))
     End Sub
 
     <Fact>
@@ -151,13 +145,6 @@ Public Class LeadsTests
         My.Settings.AutoMailEnabled = "0"
         Dim firstDay As New Date(Today.Year, Today.Month, 1)
         Dim month As Integer = ApiLeadsBetween(firstDay, firstDay.AddMonths(1).AddDays(-1)).Count
-        ' The month's apostrophe would stop every automatic save: the downloaded rows come in without it.
-        Dim correct As DataGridViewCellEventHandler =
-            Sub(s, e)
-                Dim cell As DataGridViewCell = Main.ADGV2.Rows(e.RowIndex).Cells(e.ColumnIndex)
-                If Main.ADGV2.Columns(2).HeaderText = "Serial" AndAlso Convert.ToString(cell.Value).Contains("'") Then cell.Value = Convert.ToString(cell.Value).Replace("'", "")
-            End Sub
-        Ui(Sub() AddHandler Main.ADGV2.CellValueChanged, correct)
         Try
             Ui(Sub() Raise(Main, "BtnStart_Click"))
             Assert.True(Ui(Function() Main.Timer1.Enabled AndAlso Main.Timer1.Interval = 1000))
@@ -188,10 +175,7 @@ Public Class LeadsTests
                    End Sub)
             End Try
         Finally
-            Ui(Sub()
-                   Raise(Main, "BtnStop_Click")
-                   RemoveHandler Main.ADGV2.CellValueChanged, correct
-               End Sub)
+            Ui(Sub() Raise(Main, "BtnStop_Click"))
         End Try
     End Sub
 End Class

@@ -28,6 +28,7 @@ Public Class MainWindowTests
         Dim trace As String = File.ReadAllText(logFilePath)
         Assert.Contains("Server Date is checked", trace)
         Assert.Contains("Application Update is checked", trace)
+        Assert.Contains("Server License check failed.", trace)
     End Sub
 
     <Fact>

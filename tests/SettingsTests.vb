@@ -259,6 +259,12 @@ Public Class SettingsTests
             WaitFor(Function() Main.Visible AndAlso Main.InformationLabel.Text.StartsWith("Logged in as: Demo"))
             Assert.Equal("Demo", SessionData.UserName)
             Assert.False(Ui(Function() Main.ManageUsersToolStripMenuItem.Available OrElse Main.AppSettingsToolStripMenuItem.Available))
+            ' The Settings menu itself only opens its (for Demo, empty) menu.
+            Ui(Sub()
+                   Application.OpenForms.OfType(Of FrmAppSettings)().ToList().ForEach(Sub(f) f.Close())
+                   Main.SettingsToolStripMenuItem.PerformClick()
+               End Sub)
+            Assert.False(Ui(Function() Application.OpenForms.OfType(Of FrmAppSettings)().Any()))
         Finally
             Query("DELETE FROM Users WHERE Username = 'Demo'")
             ' Back to Admin in a freshly loaded main window (the demo state is not undone by a later login).

@@ -18,9 +18,29 @@ Public Class StartupTests
 
         ' A second start of the login form adds no column twice.
         Ui(Sub() Forms.FrmStartup2.Close())
+        TakeMessages()
         Ui(Sub() Forms.FrmStartup2.Show())
+        Assert.DoesNotContain(TakeMessages(), Function(m) m.Contains("Database Error"))
         Assert.Equal(1, ColumnCount("LDetails", "MailSent"))
         Assert.Equal(1, ColumnCount("Settings", "MailFile"))
+    End Sub
+
+    <Fact>
+    Public Sub StartWithoutDBSettingsEndsAfterItsMessage()
+        Ui(Sub()
+               Forms.FrmIMDataMGR.Hide()
+               Application.OpenForms.OfType(Of Form)().Where(Function(f) TypeOf f Is FrmStartup OrElse TypeOf f Is FrmStartup2).ToList().ForEach(Sub(f) f.Close())
+           End Sub)
+        Dim settings As String = Path.Combine(Application.StartupPath, "DBSettings.txt")
+        File.Move(settings, settings & ".away")
+        Try
+            TakeMessages()
+            Ui(Sub() Forms.FrmStartup.Show())
+            WaitFor(Function() Not Application.OpenForms.OfType(Of FrmStartup)().Any())
+            Assert.Contains(TakeMessages(), Function(m) m.StartsWith("Could not connect to Database"))
+        Finally
+            File.Move(settings & ".away", settings)
+        End Try
     End Sub
 
     <Fact>

@@ -45,6 +45,22 @@ Friend Module TestProgram
         form.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, {form, EventArgs.Empty})
     End Sub
 
+    ''' <summary>Answers the next file dialog with a path through its own file name box and Open button.</summary>
+    Friend Sub AnswerFileDialog(file As String)
+        Dim answer As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler answer.Tick,
+            Sub()
+                Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "DialogForm")
+                If box Is Nothing Then Return
+                answer.Dispose()
+                Dim dialog As Object = box.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)
+                Dim part = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dialog)
+                CType(part("fileNameComboBox"), ComboBox).Text = file
+                CType(part("openSaveButton"), Button).PerformClick()
+            End Sub
+        answer.Start()
+    End Sub
+
     Friend Function Query(sql As String, ParamArray values() As Object) As DataTable
         Dim table As New DataTable()
         Using connection As New SqlConnection(GlobalVariables.ConnectionString),

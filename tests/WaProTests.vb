@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Reflection
 
 ''' <summary>
 ''' Job J15: FrmWaPro, opened by the main window's WhatsApp button (raised, as it is behind the
@@ -29,22 +28,6 @@ Public Class WaProTests
     Private Shared Function NewRecords(seen As String()) As List(Of String)
         Return Directory.GetFiles(Outbox, "*.json").Except(seen).Select(Function(f) File.ReadAllText(f)).ToList()
     End Function
-
-    ''' <summary>Answers the next file dialog with a path through its own file name box and Open button.</summary>
-    Private Shared Sub AnswerFileDialog(file As String)
-        Dim answer As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler answer.Tick,
-            Sub()
-                Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "DialogForm")
-                If box Is Nothing Then Return
-                answer.Dispose()
-                Dim dialog As Object = box.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
-                Dim part = Function(name As String) GetType(FileDialog).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog)
-                CType(part("fileNameComboBox"), ComboBox).Text = file
-                CType(part("openSaveButton"), Button).PerformClick()
-            End Sub
-        answer.Start()
-    End Sub
 
     <Fact>
     Public Sub ScanSendTextAndMediaThenDisconnect()

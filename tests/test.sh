@@ -8,7 +8,7 @@ dotnet build tests/DorriTra.Tests.vbproj -nologo -v q
 bash stubs/up.sh --fresh
 . stubs/env.sh
 out=tests/bin/Debug/net48
-rm -f "$out"/DataBackup/*.bak "$out"/colset.json
+rm -f "$out"/DataBackup/*.bak "$out"/colset.json "$out"/EventLog.txt
 set +e
 (cd "$out" && timeout 1500 xvfb-run -a -s "-screen 0 1400x900x24" mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@")
 rc=$?

@@ -10,7 +10,7 @@ Namespace DorriTra
 ''' </summary>
 Public Class FrmIMDataMGR
     ''' <summary>
-    ''' Characters ValidateSpecialCharacters refuses before downloaded leads are saved.
+    ''' Characters ValidateSpecialCharacters warns of before downloaded leads are saved.
     ''' </summary>
     Public Const SpecialCharacters As String = "'""&<>;|\`~^%$"
 
@@ -20,11 +20,7 @@ Public Class FrmIMDataMGR
         Await CheckServerLicenseAsync(LicenseFileUrl)
         Await CheckLicenseAsync()
         CheckUserStatus()
-        Try
-            GetTodaysRemindersCount()
-        Catch ex As Exception
-            LogError(ex)
-        End Try
+        GetTodaysRemindersCount()
     End Sub
 
     Private Sub FrmIMDataMGR_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
@@ -133,7 +129,7 @@ Public Class FrmIMDataMGR
     ''' reloads. Returns how many were saved.
     ''' </summary>
     Public Function SaveDownloadedLeads() As Integer
-        If Not ValidateSpecialCharacters(SpecialCharacters) Then Return 0
+        ValidateSpecialCharacters(SpecialCharacters)
         Dim saved As Integer = 0
         Try
             Using connection As New SqlConnection(GlobalVariables.ConnectionString)
@@ -186,14 +182,10 @@ Public Class FrmIMDataMGR
     Private Async Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         Timer1.Stop()
         RBtMonth.Checked = True
-        Dim firstDay As New Date(Today.Year, Today.Month, 1)
-        GlobalVariables.StDate = firstDay.ToShortDateString()
-        GlobalVariables.EnDate = firstDay.AddMonths(1).AddDays(-1).ToShortDateString()
+        RBtMonth.PerformClick()
         Await DownloadLeadsAsync()
         SaveDownloadedLeads()
         If CBool(My.Settings.AutoMailEnabled) Then
-            ' A refused save leaves the downloaded rows in the grid; the mail goes to the saved leads.
-            BtnLoadData.PerformClick()
             Dim settings As DataTable = Await CacheSettingsAsync()
             If settings IsNot Nothing Then
                 Await FrmSendMail.SendBulkMailAsync(settings.Rows(cacheSettingsTableRowIndex)("AutoMailPath").ToString())
@@ -258,7 +250,7 @@ Public Class FrmIMDataMGR
         FrmWaPro.Show()
     End Sub
 
-    Private Sub SettingsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SettingsToolStripMenuItem.Click, AppSettingsToolStripMenuItem.Click
+    Private Sub AppSettingsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AppSettingsToolStripMenuItem.Click
         FrmAppSettings.Show()
     End Sub
 

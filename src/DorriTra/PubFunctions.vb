@@ -466,7 +466,7 @@ L1:
     End Sub
 
 
-    Public Function ValidateSpecialCharacters(specialCharacters As String) As Boolean
+    Public Sub ValidateSpecialCharacters(specialCharacters As String)
         For Each row As DataGridViewRow In FrmIMDataMGR.ADGV2.Rows
             For Each cell As DataGridViewCell In row.Cells
                 If Not cell.Value Is Nothing Then
@@ -483,13 +483,13 @@ L1:
                     If ContainsSpecialCharacters(cellValue, specialCharacters) Then
                         ' Show a message with the invalid data and its location
                         MessageBox.Show($"Special characters found in row {row.Index + 1}, column {columnName}: {cellValue}")
-                        Return False ' Stop processing further if an invalid cell is found
+                        Return ' Stop processing further if an invalid cell is found
                     End If
                 End If
             Next
         Next
-        Return True
-    End Function
+
+    End Sub
 
     Public Function ContainsSpecialCharacters(Input As String, specialChars As String) As Boolean
         For Each c As Char In Input
