@@ -1,11 +1,11 @@
 #!/usr/bin/env python3
 # Stand-in for the mail server FrmSendMail sends through (System.Net.Mail.SmtpClient, settings SSL = False).
 # The README's start and test commands start it.
-# Plain SMTP on 127.0.0.1 (no TLS, no STARTTLS): EHLO/HELO, AUTH LOGIN and AUTH PLAIN (any credentials),
-# MAIL FROM, RCPT TO, DATA (dot-unstuffing), RSET, NOOP, VRFY, QUIT. Each message taken is written to
+# Plain SMTP on 127.0.0.1 (no TLS, no STARTTLS): EHLO, AUTH LOGIN (any credentials),
+# MAIL FROM, RCPT TO, DATA (dot-unstuffing), QUIT. Each message taken is written to
 # DIR/outbox/<timestamp>-<n>.eml, prefixed with Return-Path, X-Envelope-To and X-Auth-User headers.
 # Python 3 standard library only.
-import argparse, base64, binascii, datetime, itertools, os, socketserver, threading
+import argparse, base64, datetime, itertools, os, socketserver, threading
 
 COUNTER, LOCK = itertools.count(1), threading.Lock()
 
@@ -15,10 +15,7 @@ def log(peer, text):
 
 
 def b64(s):
-    try:
-        return base64.b64decode(s.strip(), validate=True).decode("utf-8", "replace")
-    except (binascii.Error, ValueError):
-        return None
+    return base64.b64decode(s.strip()).decode("utf-8", "replace")
 
 
 class Session(socketserver.StreamRequestHandler):
@@ -45,71 +42,36 @@ class Session(socketserver.StreamRequestHandler):
                 verb = verb.upper()
                 log(peer, cmdline if verb != "AUTH" else "AUTH " + arg.split(" ")[0])
                 if verb == "EHLO":
-                    self.mail_from, self.rcpts = None, []
-                    for l in ("250-localhost greets " + (arg or "client"), "250-SIZE 52428800", "250-8BITMIME",
-                              "250-AUTH PLAIN LOGIN", "250 HELP"):
-                        self.say(l)
-                elif verb == "HELO":
-                    self.mail_from, self.rcpts = None, []
-                    self.say("250 localhost")
+                    self.say("250-localhost greets " + arg)
+                    self.say("250 AUTH LOGIN")
                 elif verb == "AUTH":
                     self.auth(arg.split())
-                elif verb == "MAIL" and arg.upper().startswith("FROM:"):
+                elif verb == "MAIL":
                     self.mail_from, self.rcpts = arg[5:].strip().split(" ")[0].strip("<>"), []
                     self.say("250 2.1.0 Sender OK")
-                elif verb == "RCPT" and arg.upper().startswith("TO:"):
-                    if self.mail_from is None:
-                        self.say("503 5.5.1 MAIL first")
-                    else:
-                        self.rcpts.append(arg[3:].strip().split(" ")[0].strip("<>"))
-                        self.say("250 2.1.5 Recipient OK")
+                elif verb == "RCPT":
+                    self.rcpts.append(arg[3:].strip().split(" ")[0].strip("<>"))
+                    self.say("250 2.1.5 Recipient OK")
                 elif verb == "DATA":
-                    if not self.rcpts:
-                        self.say("503 5.5.1 RCPT first")
-                        continue
                     self.say("354 End data with <CR><LF>.<CR><LF>")
                     self.data(peer)
-                elif verb == "RSET":
-                    self.mail_from, self.rcpts = None, []
-                    self.say("250 2.0.0 OK")
-                elif verb == "NOOP":
-                    self.say("250 2.0.0 OK")
-                elif verb == "VRFY":
-                    self.say("252 2.1.5 Cannot VRFY user, but will accept message")
                 elif verb == "QUIT":
                     self.say("221 2.0.0 Bye")
                     return
-                elif verb in ("MAIL", "RCPT"):
-                    self.say("501 5.5.4 Syntax error in parameters")
-                else:
-                    self.say("502 5.5.2 Command not implemented")
         except (EOFError, ConnectionError, OSError):
             pass
 
     def auth(self, parts):
-        mech = parts[0].upper() if parts else ""
-        if mech == "PLAIN":
-            resp = parts[1] if len(parts) > 1 else (self.say("334 ") or self.line())
-            dec = b64(resp)
-            if dec is None or dec.count("\0") != 2:
-                return self.say("501 5.5.2 Cannot decode AUTH PLAIN response")
-            self.user = dec.split("\0")[1]
-        elif mech == "LOGIN":
-            user = b64(parts[1]) if len(parts) > 1 else (self.say("334 VXNlcm5hbWU6") or b64(self.line()))
-            self.say("334 UGFzc3dvcmQ6")
-            if user is None or b64(self.line()) is None:
-                return self.say("501 5.5.2 Cannot decode AUTH LOGIN response")
-            self.user = user
-        else:
-            return self.say("504 5.5.4 Unrecognized authentication type")
+        """AUTH LOGIN [user]: the user name, then the password, each in base64."""
+        self.user = b64(parts[1]) if len(parts) > 1 else (self.say("334 VXNlcm5hbWU6") or b64(self.line()))
+        self.say("334 UGFzc3dvcmQ6")
+        self.line()
         self.say("235 2.7.0 Authentication successful")
 
     def data(self, peer):
         body = bytearray()
         while True:
             raw = self.rfile.readline(1 << 20)
-            if not raw:
-                raise EOFError
             if raw in (b".\r\n", b".\n"):
                 break
             body += raw[1:] if raw.startswith(b".") else raw

@@ -1,12 +1,12 @@
 #!/usr/bin/env python3
 # Stand-in for the "WaPro" local WhatsApp gateway that FrmWaPro calls at My.Settings.WaProServerIP
 # (default http://127.0.0.1:3000/). The README's start and test commands start it.
-# Endpoints (also under a leading "api/"): GET state, GET qrcode, DELETE disconnect,
+# Endpoints: GET state, GET qrcode, DELETE disconnect,
 # GET checkPhoneNumber?phoneNumber=, POST {number}/sendtext, POST {number}/sendmedia.
-# A phone "scans" the QR code by GET or POST /scan?number=919876543210 (connects as that number).
+# A phone "scans" the QR code by GET /scan?number=919876543210 (connects as that number).
 # Registered numbers: numbers.txt beside this file. Each message taken: DIR/outbox/<timestamp>-<number>.json
 # (media bytes beside it). Python 3 standard library only.
-import argparse, base64, datetime, hashlib, json, os, re, secrets, struct, sys, threading, zlib
+import argparse, base64, datetime, hashlib, json, os, re, secrets, struct, threading, zlib
 from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
 from urllib.parse import urlsplit, parse_qs, unquote
 
@@ -18,19 +18,12 @@ STATE = {"connected": False, "user": None, "token": secrets.token_hex(16)}
 def digits(s):
     """Normalise a phone number to digits with the country code (India, 91, when 10 digits are given)."""
     d = re.sub(r"\D", "", s or "")
-    if d.startswith("00"):
-        d = d[2:]
-    if len(d) == 11 and d.startswith("0"):
-        d = d[1:]
     return "91" + d if len(d) == 10 else d
 
 
 def registered():
-    try:
-        with open(os.path.join(HERE, "numbers.txt"), encoding="utf-8") as f:
-            return {digits(l) for l in f if l.strip() and not l.lstrip().startswith("#")}
-    except OSError:
-        return set()
+    with open(os.path.join(HERE, "numbers.txt"), encoding="utf-8") as f:
+        return {digits(l) for l in f if l.strip() and not l.lstrip().startswith("#")}
 
 
 def png(token, scale=8, border=4, n=25):
@@ -60,7 +53,7 @@ def png(token, scale=8, border=4, n=25):
 
 
 def err(status, message):
-    return {"StatusCode": status, "Error": {400: "Bad Request", 403: "Forbidden", 404: "Not Found"}.get(status, "Error"),
+    return {"StatusCode": status, "Error": {400: "Bad Request", 403: "Forbidden", 404: "Not Found"}[status],
             "Message": message}
 
 
@@ -78,8 +71,7 @@ class Handler(BaseHTTPRequestHandler):
         self.send_header("Content-Type", ctype)
         self.send_header("Content-Length", str(len(body)))
         self.end_headers()
-        if self.command != "HEAD":
-            self.wfile.write(body)
+        self.wfile.write(body)
         print(f"{datetime.datetime.now():%H:%M:%S} {self.command} {self.path} -> {status}", flush=True)
 
     def do_GET(self):
@@ -96,11 +88,7 @@ class Handler(BaseHTTPRequestHandler):
         raw = self.rfile.read(n) if n else b""
         u = urlsplit(self.path)
         path = unquote(u.path).strip("/")
-        if path.lower().startswith("api/"):
-            path = path[4:]
         q = {k: v[0] for k, v in parse_qs(u.query).items()}
-        if raw and not raw.lstrip().startswith(b"{"):      # form-encoded POST /scan
-            q = {**{k: v[0] for k, v in parse_qs(raw.decode("latin-1")).items()}, **q}
         low, m = path.lower(), self.command
         with LOCK:
             if low == "state" and m == "GET":
@@ -118,8 +106,8 @@ class Handler(BaseHTTPRequestHandler):
                                             "Data": err(400, "WaPro is not connected")})
                 STATE.update(connected=False, user=None, token=secrets.token_hex(16))
                 return self.reply(200, {"Success": True, "Reason": "Disconnected", "Data": None})
-            if low == "scan" and m in ("GET", "POST"):
-                num = digits(q.get("number") or "919876543210")
+            if low == "scan" and m == "GET":
+                num = digits(q["number"])
                 STATE.update(connected=True, user=num)
                 return self.reply(200, {"Success": True, "Connected": True, "User": num})
             if low == "checkphonenumber" and m == "GET":
@@ -138,11 +126,8 @@ class Handler(BaseHTTPRequestHandler):
             return self.reply(403, err(403, "WaPro is not connected"))
         if num not in registered():
             return self.reply(404, err(404, "The number is not on whatsapp"))
-        try:
-            body = json.loads(raw.decode("utf-8-sig") or "{}")
-            media = base64.b64decode(body["base64data"], validate=True) if kind == "sendmedia" else None
-        except (ValueError, KeyError, TypeError) as e:
-            return self.reply(400, err(400, f"Bad request body: {e}"))
+        body = json.loads(raw.decode("utf-8-sig"))
+        media = base64.b64decode(body["base64data"]) if kind == "sendmedia" else None
         now = datetime.datetime.now()
         stem = os.path.join(OUTBOX, f"{now:%Y%m%d-%H%M%S-%f}-{num}")
         rec = {"Id": secrets.token_hex(10).upper(), "SenderPhoneNumber": STATE["user"], "To": num, "FromMe": True,
