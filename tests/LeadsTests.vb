@@ -29,12 +29,6 @@ Public Class LeadsTests
         If GlobalVariables.ConnectionString <> "" Then ForgetApiLeads()
     End Sub
 
-    Private Shared ReadOnly Property Main As FrmIMDataMGR
-        Get
-            Return Forms.FrmIMDataMGR
-        End Get
-    End Property
-
     Private Shared Sub ForgetApiLeads()
         Query("DELETE FROM LDetails WHERE QID LIKE '29000001%'")
     End Sub

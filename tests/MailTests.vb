@@ -7,13 +7,7 @@ Imports System.Text.RegularExpressions
 ''' read from the SMTP stand-in's outbox.
 ''' </summary>
 Public Class MailTests
-    Private Shared ReadOnly Outbox As String = Path.Combine(If(Environment.GetEnvironmentVariable("STUB_DATA"), "/tmp/dorritra-stubs"), "smtp", "outbox")
-
-    Private Shared ReadOnly Property Main As FrmIMDataMGR
-        Get
-            Return Forms.FrmIMDataMGR
-        End Get
-    End Property
+    Private Shared ReadOnly Outbox As String = Path.Combine(StubData, "smtp", "outbox")
 
     Private Shared Function TempFile(name As String, text As String) As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "dorritra-mailtests")

@@ -4,12 +4,6 @@
 ''' raised directly.
 ''' </summary>
 Public Class MainWindowTests
-    Private Shared ReadOnly Property Main As FrmIMDataMGR
-        Get
-            Return Forms.FrmIMDataMGR
-        End Get
-    End Property
-
     <Fact>
     Public Sub LoadLocksTheWindowWhenTheLicenceIsRefused()
         EnsureMainWindow()

@@ -2,8 +2,6 @@ Imports HtmlAgilityPack
 
 ''' <summary>Job J19: the public calls nothing in the program calls, each through its own code.</summary>
 Public Class PublicCallsTests
-    Private Shared ReadOnly StubData As String = If(Environment.GetEnvironmentVariable("STUB_DATA"), "/tmp/dorritra-stubs")
-
     <Fact>
     Public Sub TimestampIsTheTextAfterTheThirdBreak()
         Dim page As New HtmlDocument()

@@ -4,12 +4,6 @@
 ''' (the Settings rows, My.Settings, DBSettings.txt, the connection, the Users rows) is put back.
 ''' </summary>
 Public Class SettingsTests
-    Private Shared ReadOnly Property Main As FrmIMDataMGR
-        Get
-            Return Forms.FrmIMDataMGR
-        End Get
-    End Property
-
     Private Shared ReadOnly DBSettingsFile As String = Path.Combine(Application.StartupPath, "DBSettings.txt")
 
     ''' <summary>Opens App Settings from the main window's menu and waits for its load.</summary>

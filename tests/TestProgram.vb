@@ -9,6 +9,15 @@ Friend Module TestProgram
         End Get
     End Property
 
+    Friend ReadOnly Property Main As FrmIMDataMGR
+        Get
+            Return Forms.FrmIMDataMGR
+        End Get
+    End Property
+
+    ''' <summary>The stand-ins' data folder (stubs/up.sh).</summary>
+    Friend ReadOnly StubData As String = If(Environment.GetEnvironmentVariable("STUB_DATA"), "/tmp/dorritra-stubs")
+
     ''' <summary>Shows the start form, which opens the login form, as My.Application does.</summary>
     Friend Sub StartProgram()
         If Ui(Function() Application.OpenForms.OfType(Of FrmStartup)().Any()) Then Return

@@ -6,14 +6,7 @@ Imports System.Net
 ''' scans through the stand-in's scan address.
 ''' </summary>
 Public Class WaProTests
-    Private Shared ReadOnly StubData As String = If(Environment.GetEnvironmentVariable("STUB_DATA"), "/tmp/dorritra-stubs")
     Private Shared ReadOnly Outbox As String = Path.Combine(StubData, "wapro", "outbox")
-
-    Private Shared ReadOnly Property Main As FrmIMDataMGR
-        Get
-            Return Forms.FrmIMDataMGR
-        End Get
-    End Property
 
     ''' <summary>Selects a lead on the main window and opens WhatsApp for it, as the button does.</summary>
     Private Shared Function OpenFor(row As Integer) As FrmWaPro

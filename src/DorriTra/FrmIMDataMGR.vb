@@ -181,7 +181,6 @@ Public Class FrmIMDataMGR
 
     Private Async Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         Timer1.Stop()
-        RBtMonth.Checked = True
         RBtMonth.PerformClick()
         Await DownloadLeadsAsync()
         SaveDownloadedLeads()

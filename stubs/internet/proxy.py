@@ -76,8 +76,8 @@ def text(status, s, ctype="text/plain; charset=utf-8"):
     return status, ctype, s.encode("utf-8")
 
 
-def as_json(obj, status=200):
-    return status, "application/json; charset=utf-8", json.dumps(obj).encode("utf-8")
+def as_json(obj):
+    return 200, "application/json; charset=utf-8", json.dumps(obj).encode("utf-8")
 
 
 def q1(query, name):

@@ -341,18 +341,11 @@ def find_catalog(name):
     return next((c for c in catalogs() if c.lower() == (name or '').lower()), None)
 
 
-def guarded_coerce(v, t):
-    try:
-        return coerce(v, t)
-    except ValueError:
-        raise ValueError(_tls.err.msg)
-
-
 def open_sqlite(path):
     con = sqlite3.connect(path, isolation_level=None, check_same_thread=False, timeout=15)
     con.create_collation('DT', collate_dt)
-    con.create_function('__cv', 2, guarded_coerce)
-    con.create_function('__to_date', 1, lambda v: guarded_coerce(v, 'date'))
+    con.create_function('__cv', 2, coerce)
+    con.create_function('__to_date', 1, lambda v: coerce(v, 'date'))
     con.execute('CREATE TABLE IF NOT EXISTS %s (tbl TEXT COLLATE NOCASE, col TEXT COLLATE NOCASE, pos INTEGER, '
                 'dtype TEXT, maxlen INTEGER, is_identity INTEGER, PRIMARY KEY (tbl, col))' % SIDE)
     return con
