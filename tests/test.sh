@@ -1,16 +1,18 @@
 #!/usr/bin/env bash
 # Installs what is missing, builds everything, starts the stand-ins afresh and runs all tests
-# under Xvfb. Prints "N passed, N failed" and exits non-zero when a test fails.
+# under Xvfb. Prints "N passed, N failed" and exits non-zero when a test fails. Runs one at a time
+# on a machine, as they share the stand-ins; a run that hangs prints Mono's thread stacks.
 set -e
+[ -n "${DORRITRA_TESTS_LOCKED:-}" ] || DORRITRA_TESTS_LOCKED=1 exec flock -o /tmp/dorritra-tests.lock bash "$0" "$@"
 cd "$(dirname "$0")/.."
 bash install.sh
 dotnet build tests/DorriTra.Tests.vbproj -nologo -v q
 bash stubs/up.sh --fresh
 . stubs/env.sh
 out=tests/bin/Debug/net48
-rm -f "$out"/DataBackup/*.bak "$out"/colset.json "$out"/EventLog.txt
+rm -f "$out"/DataBackup/*.bak "$out"/colset.json "$out"/EventLog.txt "$out"/results.xml
 set +e
-(cd "$out" && timeout 1500 xvfb-run -a -s "-screen 0 1400x900x24" mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@")
+(cd "$out" && xvfb-run -a -s "-screen 0 1400x900x24" timeout -s QUIT -k 30 900 mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@")
 rc=$?
 set -e
 python3 - "$out/results.xml" <<'PY'
