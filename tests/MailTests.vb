@@ -179,8 +179,8 @@ Public Class MailTests
                         Ui(Sub() Raise(Main, "Timer1_Tick"))
                         WaitFor(Function() BulkRuns() > runs)
                     End Sub)
-                ' The downloaded month holds a company with an apostrophe, which the save refuses;
-                ' the mail still goes to the saved leads.
+                ' The downloaded month holds a company with an apostrophe: the save warns of it and
+                ' saves, and the mail goes to the saved leads.
                 Assert.All(TakeMessages(), Sub(m) Assert.StartsWith("Special characters found in row", m))
                 Assert.Contains(mails, Function(m) m.Contains("X-Envelope-To: john.miller@millersupplies.example" & vbCrLf))
                 Assert.All(mails, Sub(m) Assert.Contains("<html><body>Thanks for asking</body></html>", m))
