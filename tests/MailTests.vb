@@ -94,6 +94,9 @@ Public Class MailTests
                 Assert.Matches("content-type: text/html[^\n]*\r\n[^\r]*\r\n\r\n<html><body><p>Thank you for your enquiry</p></body></html>", mail)
                 Assert.Equal({"pricelist.txt", "catalogue.txt"}, Regex.Matches(mail, "attachment; filename=(\S+)").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
                 Assert.Contains("Mail sent To:  anita@sharmaexports.example", TakeMessages())
+                ' The attached files are closed again once the mail is sent.
+                Using attached As New FileStream(price, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+                End Using
                 Assert.Equal(count + 1, Ui(Function() My.Settings.MailsSentToday))
                 Dim lead As DataRow = Query("SELECT Status, Remark1, ReminderDate FROM LDetails WHERE QID = '900000002'").Rows(0)
                 Assert.Equal("Details Sent", lead("Status"))

@@ -135,6 +135,12 @@ Public Class MainWindowTests
                details.BtnAddRecord.PerformClick()
            End Sub)
         Assert.Contains("Please enter the Buyer Name and Company Name to save the record!", TakeMessages())
+        Ui(Sub()
+               details.TxtLID.Text = ""
+               details.TxtBuyer.Text = "Meena Iyer"
+               details.BtnAddRecord.PerformClick()
+           End Sub)
+        Assert.Contains("Please enter a numeric Lead ID and a valid Date to save the record!", TakeMessages())
         Assert.Equal(before, CInt(Scalar("SELECT COUNT(*) FROM LDetails")))
         Dim names As String = String.Join(",", Query("SELECT BName FROM LDetails ORDER BY ID").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
         Ui(Sub()

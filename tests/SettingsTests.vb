@@ -66,6 +66,7 @@ Public Class SettingsTests
     <Fact>
     Public Sub SavedSettingsAreShownAgainAndTheNextStartStillReachesTheDatabase()
         Dim restore As Action = KeepSettings()
+        Query("INSERT INTO Settings (CompanyName, MobileNo) VALUES ('Second Company', '9000000002')")
         Try
             Dim settings As FrmAppSettings = OpenSettings()
             Ui(Sub()
@@ -88,6 +89,7 @@ Public Class SettingsTests
                    settings.Close()
                End Sub)
             Assert.Equal("False", Scalar("SELECT SSL FROM Settings WHERE ID = 1"))
+            Assert.Equal("9000000002", Scalar("SELECT MobileNo FROM Settings WHERE CompanyName = 'Second Company'"))
 
             ' The next start: the login form's load reads the written file and reaches MINONIA1.
             Dim written As String = File.ReadAllLines(DBSettingsFile).Single(Function(l) l.StartsWith("MKDB1ConnectionString="))
@@ -98,23 +100,30 @@ Public Class SettingsTests
             Assert.Equal("9123456780", Scalar("SELECT MobileNo FROM Settings WHERE ID = 1"))
         Finally
             Ui(Sub() Forms.FrmStartup2.Close())
+            Query("DELETE FROM Settings WHERE CompanyName = 'Second Company'")
             restore()
         End Try
     End Sub
 
     <Fact>
-    Public Sub BackupNowWritesABakFileToTheBackupPath()
+    Public Sub BackupNowWritesABakFileOfTheDatabaseInUseToTheBackupPath()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "dorritra-backup-" & Guid.NewGuid().ToString("N"))
+        Dim catalog As String = AddCompany("Backup Traders")
+        Dim connection As String = GlobalVariables.ConnectionString
         Dim settings As FrmAppSettings = OpenSettings()
         Try
             Ui(Sub()
+                   GlobalVariables.ConnectionString = New SqlConnectionStringBuilder(connection) With {.InitialCatalog = catalog}.ConnectionString
                    settings.TxtBackupPath.Text = folder
                    settings.BtnBackup.PerformClick()
                End Sub)
             Dim backup As String = Path.Combine(folder, "DorriTraBackup-" & Today.ToString("dd-MM-yyyy") & ".bak")
             Assert.Contains("Backup done successfully to: " & backup, TakeMessages())
-            Assert.True(New FileInfo(backup).Length > 0)
+            Dim copy As String = Text.Encoding.UTF8.GetString(File.ReadAllBytes(backup))
+            Assert.Contains("Backup Traders", copy)
+            Assert.DoesNotContain("Contoso Traders", copy)
         Finally
+            GlobalVariables.ConnectionString = connection
             Ui(Sub() settings.Close())
             If Directory.Exists(folder) Then Directory.Delete(folder, True)
         End Try
@@ -124,24 +133,28 @@ Public Class SettingsTests
         Return Query("SELECT name FROM sys.databases WHERE name LIKE 'MINONIA%'").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToList()
     End Function
 
-    Private Shared Function SettingsRowsIn(catalog As String) As Integer
+    Private Shared Function SettingsIn(catalog As String, Optional sql As String = "SELECT * FROM Settings") As DataTable
         Dim builder As New SqlConnectionStringBuilder(GlobalVariables.ConnectionString) With {.InitialCatalog = catalog}
+        Dim table As New DataTable()
         Using connection As New SqlConnection(builder.ConnectionString),
-              command As New SqlCommand("SELECT COUNT(*) FROM Settings", connection)
-            connection.Open()
-            Return CInt(command.ExecuteScalar())
+              adapter As New SqlDataAdapter(sql, connection)
+            adapter.Fill(table)
         End Using
+        Return table
     End Function
 
     ''' <summary>
     ''' Add Company in App Settings (the button stays hidden, Visible = False in the designer, so its
     ''' handler is raised); gives the catalog the session was moved to, then moves it back.
     ''' </summary>
-    Private Shared Function AddCompany() As String
+    Private Shared Function AddCompany(name As String) As String
         Dim connection As String = GlobalVariables.ConnectionString
         Dim settings As FrmAppSettings = OpenSettings()
         Try
-            Ui(Sub() Raise(settings, "BtnAddCompany_Click"))
+            Ui(Sub()
+                   settings.TxtCompany.Text = name
+                   Raise(settings, "BtnAddCompany_Click")
+               End Sub)
             Assert.Equal({"Database and tables created successfully.", "New company added successfully."}, TakeMessages())
             Return New SqlConnectionStringBuilder(GlobalVariables.ConnectionString).InitialCatalog
         Finally
@@ -153,21 +166,43 @@ Public Class SettingsTests
     <Fact>
     Public Sub AddCompanyCreatesTheNextDatabaseWithItsSettingsRow()
         Dim expected As String = "MINONIA" & (CompanyDatabases().Count + 1)
-        Assert.Equal(expected, AddCompany())
+        Assert.Equal(expected, AddCompany("Fabrikam Agencies"))
         Assert.Contains(expected, CompanyDatabases())
-        Assert.Equal(1, SettingsRowsIn(expected))
-        Assert.Equal(1, SettingsRowsIn("MINONIA1"))
+        Dim added As DataRow = SettingsIn(expected).Rows.Cast(Of DataRow)().Single()
+        Assert.Equal("Fabrikam Agencies", added("CompanyName"))
+        Assert.Equal("STUBKEY0001", added("IMKey"))
+        Assert.Equal(1, SettingsIn("MINONIA1").Rows.Count)
     End Sub
 
     <Fact>
     Public Sub AddCompanyAfterASecondCompanyGetsTheNameAfterIt()
-        If Not CompanyDatabases().Contains("MINONIA2") Then AddCompany()
+        If Not CompanyDatabases().Contains("MINONIA2") Then AddCompany("Northwind Imports")
         Dim count As Integer = CompanyDatabases().Count
         Dim expected As String = "MINONIA" & (count + 1)
-        Assert.Equal(expected, AddCompany())
+        Assert.Equal(expected, AddCompany("Tailspin Exports"))
         Assert.Equal(count + 1, CompanyDatabases().Count)
-        Assert.Equal(1, SettingsRowsIn(expected))
-        Assert.Equal(1, SettingsRowsIn("MINONIA2"))
+        Assert.Equal(1, SettingsIn(expected).Rows.Count)
+        Assert.Equal(1, SettingsIn("MINONIA2").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsOpenOnAnEmptySettingsTable()
+        Dim restore As Action = KeepSettings()
+        Dim catalog As String = AddCompany("Empty Settings Co")
+        SettingsIn(catalog, "DELETE FROM Settings")
+        Try
+            EnsureMainWindow()
+            GlobalVariables.ConnectionString = New SqlConnectionStringBuilder(GlobalVariables.ConnectionString) With {.InitialCatalog = catalog}.ConnectionString
+            For Each opening As Integer In {1, 2}
+                Ui(Sub() Main.AppSettingsToolStripMenuItem.PerformClick())
+                WaitFor(Function() Forms.FrmAppSettings.Visible AndAlso Forms.FrmAppSettings.KeyPreview)
+                Assert.Contains("No data found in the Settings table.", TakeMessages())
+                Ui(Sub() Forms.FrmAppSettings.Close())
+            Next
+        Finally
+            restore()
+            SettingsIn(catalog, "INSERT INTO Settings (CompanyName) VALUES ('Empty Settings Co')")
+        End Try
     End Sub
 
     <Fact>
@@ -198,6 +233,13 @@ Public Class SettingsTests
                    settings.Activate()
                    settings.TxtInterval.Focus()
                    settings.TxtInterval.Text = "30"
+                   settings.TxtReminderDays.Focus()
+               End Sub)
+            WaitFor(Function() settings.TxtInterval.Text = "60")
+            Assert.Contains("Auto Download Interval can not be less than 60 Mins.", TakeMessages())
+            Ui(Sub()
+                   settings.TxtInterval.Focus()
+                   settings.TxtInterval.Text = "two hours"
                    settings.TxtReminderDays.Focus()
                End Sub)
             WaitFor(Function() settings.TxtInterval.Text = "60")

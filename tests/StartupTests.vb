@@ -49,9 +49,43 @@ Public Class StartupTests
         TakeMessages()
         LogIn("Admin", "wrong")
         WaitFor(Function() TakeMessagesContain("Please provide correct credentials"))
+        LogIn("Admin", "admin")
+        WaitFor(Function() TakeMessagesContain("Please provide correct credentials"))
         LogIn("Admin", "Admin", asAdmin:=False)
         WaitFor(Function() TakeMessagesContain("Please provide correct credentials"))
         Assert.False(Ui(Function() Forms.FrmIMDataMGR.Visible))
+    End Sub
+
+    <Fact>
+    Public Sub AUserOfTheUsersTableLogsIn()
+        EnsureMainWindow()
+        Query("INSERT INTO Users (Username, Password, UserType, [insert], [update], [delete]) VALUES ('Clerk3', 'Pw3', 'User', 0, 0, 0)")
+        Try
+            Ui(Sub() Main.Hide())
+            LogIn("Clerk3", "Pw3", asAdmin:=False)
+            WaitFor(Function() Main.Visible AndAlso Main.InformationLabel.Text.StartsWith("Logged in as: Clerk3"))
+            Assert.Equal("User", SessionData.UserType)
+        Finally
+            Query("DELETE FROM Users WHERE Username = 'Clerk3'")
+            Ui(Sub() Main.Hide())
+            EnsureMainWindow()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub StartWithoutTheBackupFolderMakesTheDaysBackup()
+        Ui(Sub() Application.OpenForms.OfType(Of FrmStartup2)().ToList().ForEach(Sub(f) f.Close()))
+        Dim folder As String = Path.Combine(Application.StartupPath, "DataBackup")
+        Directory.Move(folder, folder & ".away")
+        Try
+            Ui(Sub() Forms.FrmStartup2.Show())
+            Assert.True(File.Exists(Path.Combine(folder, "DorriTraBackup-" & Today.ToString("dd-MM-yyyy") & ".bak")))
+        Finally
+            Ui(Sub() Forms.FrmStartup2.Close())
+            If Directory.Exists(folder) Then Directory.Delete(folder, True)
+            Directory.Move(folder & ".away", folder)
+            TakeMessages()
+        End Try
     End Sub
 
     Private Shared Function TakeMessagesContain(text As String) As Boolean
@@ -81,6 +115,7 @@ Public Class StartupTests
         StartProgram()
         Ui(Sub()
                Forms.FrmStartup2.Show()
+               Assert.True(Forms.FrmStartup2.LblCloseStartForm.Right <= Forms.FrmStartup2.Panel3.ClientSize.Width)
                Raise(Forms.FrmStartup2, "LblCloseStartForm_Click")
            End Sub)
         Assert.False(Ui(Function() Application.OpenForms.OfType(Of FrmStartup)().Any()))

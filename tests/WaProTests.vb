@@ -130,6 +130,7 @@ Public Class WaProTests
     Public Sub TemplateFromATextFileIsSavedWithItsAttachment()
         EnsureMainWindow()
         Dim savedAttachment As String = Ui(Function() My.Settings.WaProAttachmentFileName)
+        Dim savedIndex As String = Ui(Function() My.Settings.MobileNoListIndex)
         Dim savedBody As Object = Scalar("SELECT WAPPBody FROM Settings WHERE ID = 1")
         Dim template As String = Path.Combine(Path.GetTempPath(), "wapro-template.txt")
         File.WriteAllText(template, "Dear buyer, please find our price list attached.")
@@ -156,8 +157,33 @@ Public Class WaProTests
             wa = Ui(Function() Forms.FrmWaPro)
             Ui(Sub() wa.Show())
             WaitFor(Function() wa.TxtAttchPath.Text = attachment AndAlso wa.RichTxtWaProMsg.Text = "Dear buyer, please find our price list attached.")
+            Assert.Equal("Dear buyer, please find our price list attached.", GlobalVariables.WAPPBody)
+
+            ' A save the database refuses keeps the form open and says nothing of a success.
+            Dim connection As String = GlobalVariables.ConnectionString
+            GlobalVariables.ConnectionString = New SqlConnectionStringBuilder(connection) With {.InitialCatalog = "NoSuchCatalog"}.ConnectionString
+            Try
+                Ui(Sub() Raise(wa, "BtnSaveWaPro_Click"))
+            Finally
+                GlobalVariables.ConnectionString = connection
+            End Try
+            Assert.DoesNotContain("WhatsApp Settings Saved!", TakeMessages())
+            Assert.False(Ui(Function() wa.IsDisposed))
+            Ui(Sub() wa.Close())
+
+            ' The second profile (MobileNoListIndex 1) opens with its own template.
+            Query("INSERT INTO Settings (CompanyName, WAPPBody) VALUES ('Second Profile', 'Hello from the second profile')")
+            Ui(Sub() My.Settings.MobileNoListIndex = "1")
+            wa = Ui(Function() Forms.FrmWaPro)
+            Ui(Sub() wa.Show())
+            WaitFor(Function() wa.BtnSaveWaPro.Visible)
+            Assert.Equal("Hello from the second profile", Ui(Function() wa.RichTxtWaProMsg.Text))
         Finally
-            Ui(Sub() If Not wa.IsDisposed Then wa.Close())
+            Ui(Sub()
+                   If Not wa.IsDisposed Then wa.Close()
+                   My.Settings.MobileNoListIndex = savedIndex
+               End Sub)
+            Query("DELETE FROM Settings WHERE CompanyName = 'Second Profile'")
             Query("UPDATE Settings SET WAPPBody = @p0 WHERE ID = 1", savedBody)
             Ui(Sub()
                    My.Settings.WaProAttachmentFileName = savedAttachment

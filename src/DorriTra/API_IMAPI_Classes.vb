@@ -1,10 +1,10 @@
 Namespace DorriTra
 ''' <summary>
-''' Data is typed as this same class, so a nested reply is read into the same shape.
+''' Data holds the sent message's details (id, body, sender, type).
 ''' </summary>
 Public Class SuccessResponse
     Public Property Success As Boolean
-    Public Property Data As SuccessResponse
+    Public Property Data As SendMessageData
 End Class
 
 Public Class SendMessageData

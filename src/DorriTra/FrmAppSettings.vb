@@ -56,7 +56,7 @@ Public Class FrmAppSettings
         textBox.BackColor = Color.Teal
         textBox.ForeColor = Color.White
         If textBox Is TxtInterval Then
-            If Not String.IsNullOrEmpty(TxtInterval.Text) AndAlso CInt(TxtInterval.Text) < 60 Then
+            If Not String.IsNullOrEmpty(TxtInterval.Text) AndAlso Val(TxtInterval.Text) < 60 Then
                 MessageBox.Show("Auto Download Interval can not be less than 60 Mins.", "DorriTra Manager", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 TxtInterval.Focus()
                 TxtInterval.Text = "60"
@@ -81,7 +81,7 @@ Public Class FrmAppSettings
         Using sqlConnection As New SqlConnection(ConnectionString)
             Try
                 sqlConnection.Open()
-                Dim query As String = "UPDATE Settings SET CompanyName = @CompanyName, MobileNo = @MobileNo, IMKey = @IMKey, LicenseKey = @LicenseKey, LicDate = @LicDate, BackupPath = @BackupPath, FromMail = @FromMail, FromPWD = @FromPWD, SmtpHost = @SmtpHost, SmtpPort = @SmtpPort, SSL = @SSL, AutoMailPath = @AutoMailPath"
+                Dim query As String = "UPDATE Settings SET CompanyName = @CompanyName, MobileNo = @MobileNo, IMKey = @IMKey, LicenseKey = @LicenseKey, LicDate = @LicDate, BackupPath = @BackupPath, FromMail = @FromMail, FromPWD = @FromPWD, SmtpHost = @SmtpHost, SmtpPort = @SmtpPort, SSL = @SSL, AutoMailPath = @AutoMailPath WHERE ID = @RecordId"
                 Using command As New SqlCommand(query, sqlConnection)
                     command.Parameters.AddWithValue("@CompanyName", Trim(TxtCompany.Text))
                     command.Parameters.AddWithValue("@MobileNo", Trim(TxtMobile.Text))
@@ -95,6 +95,7 @@ Public Class FrmAppSettings
                     command.Parameters.AddWithValue("@SmtpPort", Trim(TxtPort.Text))
                     command.Parameters.AddWithValue("@SSL", If(CheckBoxSSL.Checked, "True", "False"))
                     command.Parameters.AddWithValue("@AutoMailPath", TxtAutoMailPath.Text)
+                    command.Parameters.AddWithValue("@RecordId", cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("ID"))
                     command.ExecuteNonQuery()
                     command.Dispose()
                 End Using
@@ -191,6 +192,7 @@ Public Class FrmAppSettings
     End Sub
 
     Private Sub BtnAddCompany_Click(sender As Object, e As EventArgs) Handles BtnAddCompany.Click
+        Dim companyName As String = TxtCompany.Text.Trim()
         TxtCompany.Text = ""
         TxtMobile.Text = ""
         TxtMobile.Text = ""
@@ -201,7 +203,6 @@ Public Class FrmAppSettings
         TxtPort.Text = ""
         CheckBoxSSL.Checked = False
 
-        Dim companyName As String = TxtCompany.Text.Trim()
         ' Check if the company already exists in the Settings table
         Using sqlConnection As New SqlClient.SqlConnection(ConnectionString)
             Try
@@ -235,7 +236,7 @@ Public Class FrmAppSettings
                 Using command As New SqlClient.SqlCommand(query, sqlConnection)
                     command.Parameters.AddWithValue("@CompanyName", companyName)
                     command.Parameters.AddWithValue("@MobileNo", Trim(TxtMobile.Text))
-                    command.Parameters.AddWithValue("@ImKey", Trim(TxtLicKey.Text))
+                    command.Parameters.AddWithValue("@ImKey", Trim(TxtIMKey.Text))
                     command.Parameters.AddWithValue("@BackupPath", Trim(TxtBackupPath.Text))
                     command.Parameters.AddWithValue("@FromMail", TxtBxFromMail.Text)
                     command.Parameters.AddWithValue("@FromPWD", Trim(TxtBxFromPwd.Text))
@@ -314,14 +315,14 @@ Public Class FrmAppSettings
     End Sub
 
     Private Async Sub FrmAppSettings_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        cacheTableSQL.Rows.Clear()
-        cacheTableSQL.Columns.Clear()
+        cacheTableSQL?.Rows.Clear()
+        cacheTableSQL?.Columns.Clear()
 
         cacheTableSQL = Await CacheSettingsAsync()
-        LblLicenseDate.Text = cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("LicDate").ToString
 
         Dim dbConnect As String = ConnectionString
         If Not cacheTableSQL Is Nothing AndAlso cacheTableSQL.Rows.Count > 0 Then
+            LblLicenseDate.Text = cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("LicDate").ToString
             TxtCompany.Text = cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("CompanyName").ToString
             TxtMobile.Text = cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("MobileNo").ToString
             TxtIMKey.Text = cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("IMKey").ToString
@@ -351,7 +352,7 @@ Public Class FrmAppSettings
         If File.Exists(filePath) Then
             Dim settings As New Dictionary(Of String, String)
             For Each line As String In File.ReadLines(filePath)
-                Dim keyValue As String() = line.Split("="c)
+                Dim keyValue As String() = line.Split(New Char() {"="c}, 2)
                 If keyValue.Length = 2 Then
                     settings(keyValue(0).Trim()) = keyValue(1).Trim()
                 End If

@@ -59,6 +59,8 @@ Public Class FrmLeadDetails
             Catch ex As Exception
                 PubFunctions.LogError(ex)
                 MessageBox.Show(ex.Message)
+                ' The form stays open with the edits, so the user can correct them and try again.
+                Exit Sub
             Finally
                 myConnection.Close()
             End Try
@@ -75,8 +77,12 @@ Public Class FrmLeadDetails
 
     Private Sub BtnAddRecord_Click(sender As Object, e As EventArgs) Handles BtnAddRecord.Click
 
-        ' Empty or non-numeric Lead ID text throws here before any check, as does a date
-        ' Date.Parse cannot read in the current culture.
+        ' An empty or non-numeric Lead ID, or a date Date.Parse cannot read in the current
+        ' culture, is refused with a message before anything is read.
+        If Not IsNumeric(TxtLID.Text) OrElse Not IsDate(TxtDate.Text) Then
+            MessageBox.Show("Please enter a numeric Lead ID and a valid Date to save the record!")
+            Exit Sub
+        End If
         Dim LID As Long = TxtLID.Text
         Dim LeadDate As Date = Date.Parse(TxtDate.Text)
         Dim BName As String = TxtBuyer.Text

@@ -31,44 +31,46 @@ Public Class FrmSendMail
                     '*******
                     'Create / Send a mail
                     '*******
-                    Dim EMail As New MailMessage
-                    Dim smtp As New SmtpClient
+                    Using EMail As New MailMessage, smtp As New SmtpClient, attached As AttachmentCollection = EMail.Attachments
 
-                    EMail.To.Add(TxtBxToMail.Text.Trim)
-                    ' Subject and template path come from the cached settings row, not from
-                    ' TxtBxSubject or TxtBxMailPath, so edits in those boxes take effect only
-                    ' after they are saved and reloaded. The attachments, though, are read live
-                    ' from TxtBxFilePath.
-                    EMail.From = New MailAddress(cacheTableSQL.Rows(0).Item("FromMail").ToString, cacheTableSQL.Rows(0).Item("CompanyName").ToString)
-                    EMail.Subject = cacheTableSQL.Rows(0).Item("MailSubject").ToString
-                    EMail.IsBodyHtml = True
-                    EMail.Body = System.IO.File.ReadAllText(cacheTableSQL.Rows(0).Item("MailFile").ToString)
-                    smtp.Host = cacheTableSQL.Rows(0).Item("SmtpHost").ToString
-                    smtp.Port = CInt(cacheTableSQL.Rows(0).Item("SmtpPort").ToString)
-                    ' The SSL value must be text CBool accepts, such as True or False; otherwise
-                    ' it throws into the Catch.
-                    smtp.EnableSsl = CBool(Trim((cacheTableSQL.Rows(0).Item("SSL").ToString())))
-                    smtp.Credentials = New System.Net.NetworkCredential((cacheTableSQL.Rows(0).Item("FromMail").ToString), (cacheTableSQL.Rows(0).Item("FromPWD").ToString))
+                        EMail.To.Add(TxtBxToMail.Text.Trim)
+                        ' Subject and template path come from the cached settings row, not from
+                        ' TxtBxSubject or TxtBxMailPath, so edits in those boxes take effect only
+                        ' after they are saved and reloaded. The attachments, though, are read live
+                        ' from TxtBxFilePath.
+                        EMail.From = New MailAddress(cacheTableSQL.Rows(0).Item("FromMail").ToString, cacheTableSQL.Rows(0).Item("CompanyName").ToString)
+                        EMail.Subject = cacheTableSQL.Rows(0).Item("MailSubject").ToString
+                        EMail.IsBodyHtml = True
+                        EMail.Body = System.IO.File.ReadAllText(cacheTableSQL.Rows(0).Item("MailFile").ToString)
+                        smtp.Host = cacheTableSQL.Rows(0).Item("SmtpHost").ToString
+                        smtp.Port = CInt(cacheTableSQL.Rows(0).Item("SmtpPort").ToString)
+                        ' The SSL value must be text CBool accepts, such as True or False; otherwise
+                        ' it throws into the Catch.
+                        smtp.EnableSsl = CBool(Trim((cacheTableSQL.Rows(0).Item("SSL").ToString())))
+                        smtp.Credentials = New System.Net.NetworkCredential((cacheTableSQL.Rows(0).Item("FromMail").ToString), (cacheTableSQL.Rows(0).Item("FromPWD").ToString))
 
-                    'Attachment: Check if Attachment sting is empty / blank
-                    If TxtBxFilePath.Text <> "" Then
-                        'Adds the attachments listed in the TextBox, one path per line
-                        Dim separator = New String() {Environment.NewLine}
-                        ' One path per line, and blank lines are dropped. For example, "a.pdf", an
-                        ' empty line and "b.doc" give 2 attachments. A path that does not exist
-                        ' throws here, before anything is sent.
-                        Dim files = Me.TxtBxFilePath.Text.Split(separator, StringSplitOptions.RemoveEmptyEntries)
-                        For Each f As String In files
-                            Dim a As Attachment
-                            a = New System.Net.Mail.Attachment(Trim(f))
-                            EMail.Attachments.Add(a)
-                        Next
-                    Else
-                        'Do nothing
-                    End If
-                    ' If Send fails, control jumps to the Catch, so the counter and the lead
-                    ' record stay unchanged.
-                    smtp.Send(EMail)
+                        'Attachment: Check if Attachment sting is empty / blank
+                        If TxtBxFilePath.Text <> "" Then
+                            'Adds the attachments listed in the TextBox, one path per line
+                            Dim separator = New String() {Environment.NewLine}
+                            ' One path per line, and blank lines are dropped. For example, "a.pdf", an
+                            ' empty line and "b.doc" give 2 attachments. A path that does not exist
+                            ' throws here, before anything is sent.
+                            Dim files = Me.TxtBxFilePath.Text.Split(separator, StringSplitOptions.RemoveEmptyEntries)
+                            For Each f As String In files
+                                Dim a As Attachment
+                                a = New System.Net.Mail.Attachment(Trim(f))
+                                EMail.Attachments.Add(a)
+                            Next
+                        Else
+                            'Do nothing
+                        End If
+                        ' If Send fails, control jumps to the Catch, so the counter and the lead
+                        ' record stay unchanged. Either way the message, its attachments and the
+                        ' client are disposed, which closes the attached files (Mono's MailMessage
+                        ' does not dispose its attachments itself).
+                        smtp.Send(EMail)
+                    End Using
 
                     MsgBox("Mail sent To:  " & TxtBxToMail.Text.Trim)
                     My.Settings.MailsSentToday = My.Settings.MailsSentToday + 1
@@ -254,7 +256,7 @@ Public Class FrmSendMail
                     If My.Settings.MailsSentToday >= CInt(Val(My.Settings.AutoMailingLimit)) Then Exit For
                     Dim address As String = Convert.ToString(lead.Cells("BEmail").Value).Trim()
                     progress.lblStatus.Text = "Sending mail to: " & address
-                    Using mail As New MailMessage()
+                    Using mail As New MailMessage(), attached As AttachmentCollection = mail.Attachments
                         mail.To.Add(address)
                         mail.From = New MailAddress(row("FromMail").ToString(), row("CompanyName").ToString())
                         mail.Subject = row("MailSubject").ToString()

@@ -102,7 +102,7 @@ Partial Class FrmStartup2
         Me.LblCloseStartForm.BackColor = System.Drawing.Color.Transparent
         Me.LblCloseStartForm.Font = New System.Drawing.Font("Segoe UI", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.LblCloseStartForm.ForeColor = System.Drawing.Color.White
-        Me.LblCloseStartForm.Location = New System.Drawing.Point(611, -1)
+        Me.LblCloseStartForm.Location = New System.Drawing.Point(519, -1)
         Me.LblCloseStartForm.Name = "LblCloseStartForm"
         Me.LblCloseStartForm.Size = New System.Drawing.Size(27, 31)
         Me.LblCloseStartForm.TabIndex = 10

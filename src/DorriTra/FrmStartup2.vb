@@ -119,7 +119,7 @@ Public Class FrmStartup2
 
             Case "demo"
                 ' Check the user credentials
-                If username.ToLower = "melmetia" AndAlso password = "<ADMIN_PASSWORD>" Then
+                If username.ToLower = "melmetia" AndAlso PubFunctions.AuthenticateUser(username, password, Utype) Then
                     SessionData.UserName = UsernameTextBox.Text.Trim()
                     ShowMainForm()
                 Else
@@ -137,7 +137,7 @@ Public Class FrmStartup2
                 End If
             Case "melmetia"
                 ' Handle case where InitialUsername is "melmetia"
-                If username.ToLower = "melmetia" AndAlso password = "<ADMIN_PASSWORD>" Then
+                If username.ToLower = "melmetia" AndAlso PubFunctions.AuthenticateUser(username, password, Utype) Then
                     SessionData.UserName = UsernameTextBox.Text.Trim()
                     ' If the credentials are correct, show the main form
                     ShowMainForm()
@@ -148,7 +148,7 @@ Public Class FrmStartup2
 
             Case "MelmeTia"
 
-                If username.ToLower = "melmetia" AndAlso password = "<ADMIN_PASSWORD>" Then
+                If username.ToLower = "melmetia" AndAlso PubFunctions.AuthenticateUser(username, password, Utype) Then
                     SessionData.UserName = UsernameTextBox.Text.Trim()
                     ShowMainForm()
                 Else
@@ -157,7 +157,7 @@ Public Class FrmStartup2
 
             Case "Admin"
 
-                If username.ToLower = "admin" AndAlso password = "<ADMIN_PASSWORD>" Then
+                If username.ToLower = "admin" AndAlso PubFunctions.AuthenticateUser(username, password, Utype) Then
                     SessionData.UserName = UsernameTextBox.Text.Trim()
                     ShowMainForm()
                 Else
@@ -166,7 +166,7 @@ Public Class FrmStartup2
 
             Case "admin"
 
-                If username.ToLower = "admin" AndAlso password = "<ADMIN_PASSWORD>" Then
+                If username.ToLower = "admin" AndAlso PubFunctions.AuthenticateUser(username, password, Utype) Then
                     SessionData.UserName = UsernameTextBox.Text.Trim()
                     ShowMainForm()
                 Else
@@ -180,7 +180,11 @@ Public Class FrmStartup2
                 End If
 
             Case Else
-                MessageBox.Show("Please provide correct credentials and try again!!.", "Authentication Error")
+                If PubFunctions.AuthenticateUser(username, password, Utype) Then
+                    ShowMainForm()
+                Else
+                    MessageBox.Show("Please provide correct credentials and try again!!.", "Authentication Error")
+                End If
 
         End Select
     End Sub
@@ -202,7 +206,7 @@ Public Class FrmStartup2
             ElseIf taxProService.Status = ServiceControllerStatus.Stopped Then
                 ' Start the service
                 taxProService.Start()
-                taxProService.WaitForStatus(ServiceControllerStatus.Running)
+                taxProService.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30))
                 If taxProService.Status = ServiceControllerStatus.Running Then
                     MsgBox("SQL Server service started successfully.")
                 Else

@@ -56,10 +56,9 @@ Public Class FrmWaPro
         Dim segmentStep As Double = 1.0 / (segmentCount - 1)
 
 
-        ' CInt rounds to the nearest whole number instead of truncating, so segmentPercentage
-        ' below runs from about -0.5 to 0.5 rather than 0 to 1. Example: 0.76 / 0.2 = 3.8 rounds
-        ' to 4, giving (0.76 - 0.8) / 0.2 = -0.2, a shade pushed from Yellow away from AliceBlue.
-        Dim segmentIndex As Integer = CInt(progressPercentage / segmentStep)
+        ' Int truncates, so segmentPercentage below runs from 0 to 1 within the segment. Example:
+        ' 0.76 / 0.2 = 3.8 gives 3, and (0.76 - 0.6) / 0.2 = 0.8, a shade from Green towards Yellow.
+        Dim segmentIndex As Integer = Int(progressPercentage / segmentStep)
 
         Dim segmentPercentage As Double = (progressPercentage - segmentIndex * segmentStep) / segmentStep
 
@@ -78,8 +77,8 @@ Public Class FrmWaPro
 
     Private Function InterpolateColors(startColor As Color, endColor As Color, percentage As Double) As Color
 
-        ' The clamp to 0..255 keeps Color.FromArgb from throwing when percentage is negative and
-        ' the blend runs outside both colours.
+        ' The clamp to 0..255 keeps Color.FromArgb from throwing should the blend run outside
+        ' both colours.
         Dim red As Integer = Math.Max(Math.Min((1 - percentage) * startColor.R + percentage * endColor.R, 255), 0)
         Dim green As Integer = Math.Max(Math.Min((1 - percentage) * startColor.G + percentage * endColor.G, 255), 0)
         Dim blue As Integer = Math.Max(Math.Min((1 - percentage) * startColor.B + percentage * endColor.B, 255), 0)
@@ -94,6 +93,7 @@ Public Class FrmWaPro
 
         Dim connectedImagePath As String = Path.Combine(Application.StartupPath, "WaProStatus.jpg")
         If File.Exists(connectedImagePath) Then
+            PictureBox1.BackgroundImage?.Dispose()
             PictureBox1.BackgroundImage = Image.FromFile(connectedImagePath)
             PictureBox1.BackgroundImageLayout = ImageLayout.Stretch
         End If
@@ -122,6 +122,7 @@ Public Class FrmWaPro
 
         Dim notConnectedImagePath As String = Path.Combine(Application.StartupPath, "NotConnected.jpg")
         If File.Exists(notConnectedImagePath) Then
+            PictureBox1.BackgroundImage?.Dispose()
             PictureBox1.BackgroundImage = Image.FromFile(notConnectedImagePath)
             PictureBox1.BackgroundImageLayout = ImageLayout.Stretch
         End If
@@ -190,12 +191,13 @@ Public Class FrmWaPro
             Catch ex As Exception
                 PubFunctions.LogError(ex)
                 MessageBox.Show(ex.Message)
+                Exit Sub
             Finally
                 connection.Close()
             End Try
         End Using
-        ' These lines run even if the UPDATE threw, because the catch only logs and shows the
-        ' error. The attachment path is kept in user settings, never in the Settings table.
+        ' Reached only when the UPDATE succeeded. The attachment path is kept in user settings,
+        ' never in the Settings table.
         GlobalVariables.WAPPBody = Me.RichTxtWaProMsg.Text
         My.Settings.WaProAttachmentFileName = Me.TxtAttchPath.Text
         My.Settings.Save()
@@ -212,28 +214,29 @@ Public Class FrmWaPro
         End Using
     End Sub
     Private Sub BtnAttchMsg_Click(sender As Object, e As EventArgs) Handles BtnAttchMsg.Click
-        Dim fileDialog As New OpenFileDialog() With {
+        Using fileDialog As New OpenFileDialog() With {
             .Filter = "Text Files (*.txt)|*.txt|All Files (*.*)|*.*",
             .Title = "Select a Text File"
         }
-        fileDialog.Filter = "Text Files (*.txt)|*.txt|All Files (*.*)|*.*"
-        fileDialog.Title = "Select a Text File"
-        fileDialog.InitialDirectory = System.Windows.Forms.Application.StartupPath
-        If fileDialog.ShowDialog() = DialogResult.OK Then
-            Dim filePath As String = fileDialog.FileName
-            Dim fileContent As String = File.ReadAllText(filePath)
-            RichTxtWaProMsg.Text = fileContent
-        End If
+            fileDialog.Filter = "Text Files (*.txt)|*.txt|All Files (*.*)|*.*"
+            fileDialog.Title = "Select a Text File"
+            fileDialog.InitialDirectory = System.Windows.Forms.Application.StartupPath
+            If fileDialog.ShowDialog() = DialogResult.OK Then
+                Dim filePath As String = fileDialog.FileName
+                Dim fileContent As String = File.ReadAllText(filePath)
+                RichTxtWaProMsg.Text = fileContent
+            End If
+        End Using
         TxtAttchPath.Text = ""
     End Sub
 
     Private Async Sub FrmWaPro_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
+        RecordId = CInt(My.Settings.MobileNoListIndex)
         Await ResetUIAsync()
         Dim toBeUpdatedMobileNumber As String
         toBeUpdatedMobileNumber = Me.TxtSelectedNumber.Text
         LblWaProServer.Text = "WaPro Server IP: " & My.Settings.WaProServerIP
-        RecordId = CInt(My.Settings.MobileNoListIndex)
 
         Try
 
@@ -253,10 +256,9 @@ Public Class FrmWaPro
         PubFunctions.cacheTableSQL = Await PubFunctions.CacheSettingsAsync()
         PictureBox1.Image = Nothing
         Me.TxtAttchPath.Text = My.Settings.WaProAttachmentFileName
-        ' RecordId is read here before FrmWaPro_Load assigns it from MobileNoListIndex, so the row
-        ' taken is whatever RecordId holds when the form loads, which is 0 unless the caller set
-        ' it. The template is appended to any text already in the box rather than replacing it.
-        Me.RichTxtWaProMsg.Text = Me.RichTxtWaProMsg.Text & PubFunctions.cacheTableSQL.Rows(RecordId).Item("WAPPBody").ToString
+        ' RecordId is the profile index FrmWaPro_Load took from MobileNoListIndex, so the template
+        ' of the selected profile replaces any text in the box.
+        Me.RichTxtWaProMsg.Text = PubFunctions.cacheTableSQL.Rows(RecordId).Item("WAPPBody").ToString
         ' With 10 ms ticks the animation needs 50 ticks, so it takes at least half a second. The
         ' WinForms timer cannot fire faster than the system clock resolution, so it usually takes
         ' longer.
@@ -359,8 +361,8 @@ Public Class FrmWaPro
 
                 PictureBox1.Refresh()
                 Dim responseData = Await response.Content.ReadAsByteArrayAsync()
-                Using imageStream As New MemoryStream(responseData)
-                    Dim qrBitmap As New Bitmap(imageStream, False)
+                Using imageStream As New MemoryStream(responseData), streamBitmap As New Bitmap(imageStream, False)
+                    Dim qrBitmap As New Bitmap(streamBitmap)
                     PictureBox1.Image = qrBitmap
                     LblStatusMsg.Text = "WaPro is not connected to any WhatsApp Number currently! Please scan the QR Code and connect!"
                     Timer2.Stop()
@@ -407,14 +409,14 @@ Public Class FrmWaPro
 
             If waProService.Status = ServiceControllerStatus.Running Then
                 waProService.Stop()
-                ' WaitForStatus has no timeout here, so the UI thread waits until the service
-                ' reaches each state. Stopping and starting a Windows service needs rights to
-                ' control it, and a denial lands in the catch.
-                waProService.WaitForStatus(ServiceControllerStatus.Stopped)
+                ' Each wait runs off the UI thread and gives up after 30 seconds, landing in the
+                ' catch. Stopping and starting a Windows service needs rights to control it, and a
+                ' denial lands in the catch too.
+                Await Task.Run(Sub() waProService.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30)))
             End If
 
             waProService.Start()
-            waProService.WaitForStatus(ServiceControllerStatus.Running)
+            Await Task.Run(Sub() waProService.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30)))
 
             MessageBox.Show("WAPro-API Service has been restarted successfully.")
 
@@ -533,16 +535,16 @@ Public Class FrmWaPro
                             ' gone out, and Remark2 and the counter stay unchanged.
                             Dim cellValue As Object = My.Forms.FrmIMDataMGR.ADGV2.SelectedCells(0).DataGridView.Rows(My.Forms.FrmIMDataMGR.ADGV2.SelectedCells(0).RowIndex).Cells(columnIndex).Value
                             Dim UpdateQuery As String = "Update LDetails Set Remark2=@Remark2  Where QID=@QID"
-                            Dim connection As New SqlConnection(GlobalVariables.ConnectionString)
-                            connection.Open()
-                            ' Create a command with parameters
-                            Using command As SqlCommand = New SqlCommand(UpdateQuery, connection)
-                                command.Parameters.AddWithValue("@Remark2", "WhatsApp Sent")
-                                command.Parameters.AddWithValue("@QID", Convert.ToString(cellValue))
-                                command.ExecuteNonQuery()
-                                command.Dispose()
+                            Using connection As New SqlConnection(GlobalVariables.ConnectionString)
+                                connection.Open()
+                                ' Create a command with parameters
+                                Using command As SqlCommand = New SqlCommand(UpdateQuery, connection)
+                                    command.Parameters.AddWithValue("@Remark2", "WhatsApp Sent")
+                                    command.Parameters.AddWithValue("@QID", Convert.ToString(cellValue))
+                                    command.ExecuteNonQuery()
+                                    command.Dispose()
+                                End Using
                             End Using
-                            connection.Close()
                             ' The counter rises only after the gateway reports Success and the
                             ' lead row has been marked.
                             My.Settings.WappSentToday += 1
@@ -585,16 +587,16 @@ Public Class FrmWaPro
                             Next
                             Dim cellValue As Object = My.Forms.FrmIMDataMGR.ADGV2.SelectedCells(0).DataGridView.Rows(My.Forms.FrmIMDataMGR.ADGV2.SelectedCells(0).RowIndex).Cells(columnIndex).Value
                             Dim UpdateQuery As String = "Update LDetails Set Remark2=@Remark2  Where QID=@QID"
-                            Dim connection As New SqlConnection(GlobalVariables.ConnectionString)
-                            connection.Open()
-                            ' Create a command with parameters
-                            Using command As SqlCommand = New SqlCommand(UpdateQuery, connection)
-                                command.Parameters.AddWithValue("@Remark2", "WhatsApp Sent")
-                                command.Parameters.AddWithValue("@QID", Convert.ToString(cellValue))
-                                command.ExecuteNonQuery()
-                                command.Dispose()
+                            Using connection As New SqlConnection(GlobalVariables.ConnectionString)
+                                connection.Open()
+                                ' Create a command with parameters
+                                Using command As SqlCommand = New SqlCommand(UpdateQuery, connection)
+                                    command.Parameters.AddWithValue("@Remark2", "WhatsApp Sent")
+                                    command.Parameters.AddWithValue("@QID", Convert.ToString(cellValue))
+                                    command.ExecuteNonQuery()
+                                    command.Dispose()
+                                End Using
                             End Using
-                            connection.Close()
                             My.Settings.WappSentToday += 1
                             My.Settings.Save()
                             Me.Close()

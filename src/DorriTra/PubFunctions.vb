@@ -260,7 +260,7 @@ Public Module PubFunctions
                     command.Parameters.Add("@Username", SqlDbType.NVarChar).Value = username.ToLower()
                     connection.Open()
                     Using reader As SqlDataReader = command.ExecuteReader()
-                        If reader.Read() AndAlso reader("Password").ToString.ToLower() = password.ToLower() AndAlso reader("UserType").ToString.ToLower() = userType.ToLower() Then
+                        If reader.Read() AndAlso reader("Password").ToString() = password AndAlso reader("UserType").ToString.ToLower() = userType.ToLower() Then
                             PopulateSessionData(reader)
                             Return True
                         End If
@@ -335,7 +335,8 @@ Public Module PubFunctions
 
     Public Function GetLastBackupDate() As Date
 
-        Dim backupFolder As String = Application.StartupPath & "\DataBackup"
+        Dim backupFolder As String = If(FrmAppSettings.TxtBackupPath.Text <> "", FrmAppSettings.TxtBackupPath.Text, Application.StartupPath & "\DataBackup")
+        If Not Directory.Exists(backupFolder) Then Return Nothing
         Dim backupFiles() As String = Directory.GetFiles(backupFolder, "*.bak")
         Array.Sort(backupFiles, Function(x, y) File.GetLastWriteTime(y).CompareTo(File.GetLastWriteTime(x)))
 
@@ -402,7 +403,7 @@ Public Module PubFunctions
     End Sub
 
     Public Sub PerformBackup(BackupPath As String)
-        appStopwatch.Start()
+        appStopwatch.Restart()
 
         ' Handle errors by jumping to the L1 label
         On Error GoTo L1
@@ -423,7 +424,8 @@ Public Module PubFunctions
 
             With dbCmd
                 .CommandType = CommandType.Text
-                .CommandText = "BACKUP DATABASE [MINONIA1] TO DISK = @BackupPath WITH NOFORMAT, INIT, NAME = N'MINONIA1-Full Database Backup', SKIP, NOREWIND, NOUNLOAD, STATS = 10"
+                .CommandText = "BACKUP DATABASE @DatabaseName TO DISK = @BackupPath WITH NOFORMAT, INIT, NAME = N'MINONIA1-Full Database Backup', SKIP, NOREWIND, NOUNLOAD, STATS = 10"
+                .Parameters.AddWithValue("@DatabaseName", dbConn.Database)
                 .Parameters.AddWithValue("@BackupPath", BackupPath)
 
                 .Connection = dbConn
@@ -1064,7 +1066,7 @@ L1:
                 GlobalVariables.B64LDate = Convert.ToBase64String(keyByteArray)
 
                 ' Assign values to global variables
-                GlobalVariables.WAPPBody = selectedRow.ToString
+                GlobalVariables.WAPPBody = selectedRow("WAPPBody").ToString()
                 GlobalVariables.IMKey = selectedRow("IMKey").ToString()
                 GlobalVariables.selectedCompany = selectedRow("CompanyName").ToString()
                 GlobalVariables.selectedMobile = selectedRow("MobileNo").ToString()

@@ -490,9 +490,9 @@ class Session:
         return Result()
 
     def backup(self, toks, params):
-        """BACKUP DATABASE [db] TO DISK = @p WITH ...: a copy of the catalog file at that path."""
-        real = find_catalog(read_name(toks, 2)[0][-1])
-        path = params.get(next(t for t in toks if t.k == 'var').t[1:].lower())
+        """BACKUP DATABASE [db] or @db TO DISK = @p WITH ...: a copy of the catalog file at that path."""
+        real = find_catalog(str(params.get(toks[2].t[1:].lower())) if toks[2].k == 'var' else read_name(toks, 2)[0][-1])
+        path = params.get([t for t in toks if t.k == 'var'][-1].t[1:].lower())
         target = str(path).replace('\\', '/')
         if not os.path.isdir(os.path.dirname(target) or '.'):
             raise SqlError(3201, "Cannot open backup device '%s'. Operating system error 3(The system cannot find the "
