@@ -21,6 +21,7 @@ Public Module TestUi
                 Dim closer As New System.Windows.Forms.Timer With {.Interval = 100}
                 AddHandler closer.Tick, AddressOf CloseMessageBoxes
                 closer.Start()
+                AddHandler Application.ThreadException, AddressOf KeepUnhandled
                 started.Set()
                 Application.Run()
             End Sub)
@@ -28,6 +29,13 @@ Public Module TestUi
         uiThread.SetApartmentState(ApartmentState.STA)
         uiThread.Start()
         started.WaitOne()
+    End Sub
+
+    ''' <summary>Keeps what a handler leaves unhandled as a message, so that the UI thread goes on.</summary>
+    Private Sub KeepUnhandled(sender As Object, e As ThreadExceptionEventArgs)
+        SyncLock Messages
+            Messages.Add("Unhandled: " & e.Exception.Message)
+        End SyncLock
     End Sub
 
     Private Sub CloseMessageBoxes(sender As Object, e As EventArgs)
