@@ -17,6 +17,7 @@ Public Class SettingsTests
 
     ''' <summary>Keeps what saving the settings changes and returns the code that puts it back.</summary>
     Private Shared Function KeepSettings() As Action
+        EnsureMainWindow()
         Dim rows As DataTable = Query("SELECT * FROM Settings")
         Dim names As String() = {"AutoBackupEnabled", "AutoMailEnabled", "UserLoginFlag", "DownloadInterval", "SetAutoReminderDays", "AutoMailingLimit", "MultiAccEnabled"}
         Dim values As Object() = Ui(Function() names.Select(Function(n) My.MySettings.Default(n)).ToArray())
@@ -113,7 +114,7 @@ Public Class SettingsTests
         Dim settings As FrmAppSettings = OpenSettings()
         Try
             Ui(Sub()
-                   GlobalVariables.ConnectionString = New SqlConnectionStringBuilder(connection) With {.InitialCatalog = catalog}.ConnectionString
+                   GlobalVariables.ConnectionString = ConnectionTo(catalog)
                    settings.TxtBackupPath.Text = folder
                    settings.BtnBackup.PerformClick()
                End Sub)
@@ -133,11 +134,10 @@ Public Class SettingsTests
         Return Query("SELECT name FROM sys.databases WHERE name LIKE 'MINONIA%'").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToList()
     End Function
 
-    Private Shared Function SettingsIn(catalog As String, Optional sql As String = "SELECT * FROM Settings") As DataTable
-        Dim builder As New SqlConnectionStringBuilder(GlobalVariables.ConnectionString) With {.InitialCatalog = catalog}
+    Private Shared Function SettingsIn(catalog As String) As DataTable
         Dim table As New DataTable()
-        Using connection As New SqlConnection(builder.ConnectionString),
-              adapter As New SqlDataAdapter(sql, connection)
+        Using connection As New SqlConnection(ConnectionTo(catalog)),
+              adapter As New SqlDataAdapter("SELECT * FROM Settings", connection)
             adapter.Fill(table)
         End Using
         Return table
@@ -189,10 +189,9 @@ Public Class SettingsTests
     Public Sub SettingsOpenOnAnEmptySettingsTable()
         Dim restore As Action = KeepSettings()
         Dim catalog As String = AddCompany("Empty Settings Co")
-        SettingsIn(catalog, "DELETE FROM Settings")
+        GlobalVariables.ConnectionString = ConnectionTo(catalog)
+        Query("DELETE FROM Settings")
         Try
-            EnsureMainWindow()
-            GlobalVariables.ConnectionString = New SqlConnectionStringBuilder(GlobalVariables.ConnectionString) With {.InitialCatalog = catalog}.ConnectionString
             For Each opening As Integer In {1, 2}
                 Ui(Sub() Main.AppSettingsToolStripMenuItem.PerformClick())
                 WaitFor(Function() Forms.FrmAppSettings.Visible AndAlso Forms.FrmAppSettings.KeyPreview)
@@ -200,8 +199,8 @@ Public Class SettingsTests
                 Ui(Sub() Forms.FrmAppSettings.Close())
             Next
         Finally
+            Query("INSERT INTO Settings (CompanyName) VALUES ('Empty Settings Co')")
             restore()
-            SettingsIn(catalog, "INSERT INTO Settings (CompanyName) VALUES ('Empty Settings Co')")
         End Try
     End Sub
 
@@ -229,21 +228,16 @@ Public Class SettingsTests
     Public Sub IntervalUnderAnHourAndNonNumericReminderDaysAreRefused()
         Dim settings As FrmAppSettings = OpenSettings()
         Try
-            Ui(Sub()
-                   settings.Activate()
-                   settings.TxtInterval.Focus()
-                   settings.TxtInterval.Text = "30"
-                   settings.TxtReminderDays.Focus()
-               End Sub)
-            WaitFor(Function() settings.TxtInterval.Text = "60")
-            Assert.Contains("Auto Download Interval can not be less than 60 Mins.", TakeMessages())
-            Ui(Sub()
-                   settings.TxtInterval.Focus()
-                   settings.TxtInterval.Text = "two hours"
-                   settings.TxtReminderDays.Focus()
-               End Sub)
-            WaitFor(Function() settings.TxtInterval.Text = "60")
-            Assert.Contains("Auto Download Interval can not be less than 60 Mins.", TakeMessages())
+            Ui(Sub() settings.Activate())
+            For Each typed As String In {"30", "two hours"}
+                Ui(Sub()
+                       settings.TxtInterval.Focus()
+                       settings.TxtInterval.Text = typed
+                       settings.TxtReminderDays.Focus()
+                   End Sub)
+                WaitFor(Function() settings.TxtInterval.Text = "60")
+                Assert.Contains("Auto Download Interval can not be less than 60 Mins.", TakeMessages())
+            Next
             Ui(Sub()
                    settings.TxtReminderDays.Focus()
                    settings.TxtReminderDays.Text = "seven"

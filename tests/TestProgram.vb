@@ -70,6 +70,11 @@ Friend Module TestProgram
         answer.Start()
     End Sub
 
+    ''' <summary>The program's connection string, pointed at another catalog.</summary>
+    Friend Function ConnectionTo(catalog As String) As String
+        Return New SqlConnectionStringBuilder(GlobalVariables.ConnectionString) With {.InitialCatalog = catalog}.ConnectionString
+    End Function
+
     Friend Function Query(sql As String, ParamArray values() As Object) As DataTable
         Dim table As New DataTable()
         Using connection As New SqlConnection(GlobalVariables.ConnectionString),

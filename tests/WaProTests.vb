@@ -161,7 +161,7 @@ Public Class WaProTests
 
             ' A save the database refuses keeps the form open and says nothing of a success.
             Dim connection As String = GlobalVariables.ConnectionString
-            GlobalVariables.ConnectionString = New SqlConnectionStringBuilder(connection) With {.InitialCatalog = "NoSuchCatalog"}.ConnectionString
+            GlobalVariables.ConnectionString = ConnectionTo("NoSuchCatalog")
             Try
                 Ui(Sub() Raise(wa, "BtnSaveWaPro_Click"))
             Finally
