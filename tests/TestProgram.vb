@@ -54,14 +54,19 @@ Friend Module TestProgram
         form.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, {form, EventArgs.Empty})
     End Sub
 
-    ''' <summary>Answers the next file dialog with a path through its own file name box and Open button.</summary>
+    ''' <summary>Answers the next file dialog with a path through its own file name box and Open button,
+    ''' again on each tick until that dialog has closed.</summary>
     Friend Sub AnswerFileDialog(file As String)
         Dim answer As New System.Windows.Forms.Timer With {.Interval = 100}
+        Dim box As Form = Nothing
         AddHandler answer.Tick,
             Sub()
-                Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "DialogForm")
+                If box Is Nothing Then box = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "DialogForm" AndAlso f.Visible)
                 If box Is Nothing Then Return
-                answer.Dispose()
+                If Not box.Visible Then
+                    answer.Dispose()
+                    Return
+                End If
                 Dim dialog As Object = box.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)
                 Dim part = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dialog)
                 CType(part("fileNameComboBox"), ComboBox).Text = file

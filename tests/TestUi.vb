@@ -48,16 +48,26 @@ Public Module TestUi
         Next
     End Sub
 
-    ''' <summary>Runs the code on the UI thread and returns its result.</summary>
+    ''' <summary>Runs the code on the UI thread and returns its result. A call that the UI thread
+    ''' does not finish in two minutes fails its test, and every later call fails at once.</summary>
     Public Function Ui(Of T)(code As Func(Of T)) As T
-        EnsureStarted()
-        Return CType(host.Invoke(code), T)
+        Return CType(Run(code), T)
     End Function
 
     Public Sub Ui(code As Action)
-        EnsureStarted()
-        host.Invoke(code)
+        Run(code)
     End Sub
+
+    Private stuck As Boolean
+
+    Private Function Run(code As [Delegate]) As Object
+        EnsureStarted()
+        If stuck Then Throw New TimeoutException("The UI thread is still in an earlier call")
+        Dim pending As IAsyncResult = host.BeginInvoke(code)
+        stuck = Not pending.AsyncWaitHandle.WaitOne(TimeSpan.FromMinutes(2))
+        If stuck Then Throw New TimeoutException("The UI thread did not finish the call in 2 minutes")
+        Return host.EndInvoke(pending)
+    End Function
 
     ''' <summary>Waits, while the UI thread goes on, until the condition holds on it.</summary>
     Public Sub WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 30)

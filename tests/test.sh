@@ -10,10 +10,15 @@ dotnet build tests/DorriTra.Tests.vbproj -nologo -v q
 bash stubs/up.sh --fresh
 . stubs/env.sh
 out=tests/bin/Debug/net48
-rm -f "$out"/DataBackup/*.bak "$out"/colset.json "$out"/EventLog.txt "$out"/results.xml
+rm -f "$out"/DataBackup/*.bak "$out"/colset.json "$out"/EventLog.txt "$out"/results.xml "$out"/run.log
 set +e
-(cd "$out" && xvfb-run -a -s "-screen 0 1400x900x24" timeout -s QUIT -k 30 900 mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@")
-rc=$?
+(cd "$out" && xvfb-run -a -s "-screen 0 1400x900x24" timeout -s QUIT -k 30 900 mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@") 2>&1 | tee "$out/run.log"
+rc=${PIPESTATUS[0]}
+# After a hang, the threads that stand in the program's or the tests' code, with their top frames.
+[ -f "$out/results.xml" ] || awk -v lib='^(System|Xunit|Mono|Microsoft|TestFramework|<unknown>|\\(wrapper)' '
+  /^"/ { if (keep) printf "%s", t; t = $0 "\n"; keep = 0; n = 0; next }
+  /^  at / { own = $2 !~ lib; keep = keep || own; if (n++ < 4 || own) t = t $0 "\n" }
+  END { if (keep) printf "%s", t }' "$out/run.log" | cut -c1-160 | head -60
 set -e
 python3 - "$out/results.xml" <<'PY'
 import sys, xml.etree.ElementTree as ET
