@@ -1,7 +1,8 @@
 #!/usr/bin/env bash
 # Installs what is missing, builds everything, starts the stand-ins afresh and runs all tests
 # under Xvfb. Prints "N passed, N failed" and exits non-zero when a test fails. Runs one at a time
-# on a machine, as they share the stand-ins; a run that hangs prints Mono's thread stacks.
+# on a machine, as they share the stand-ins; the tests start once Xvfb's socket is there; a run
+# that hangs prints Mono's thread stacks.
 set -e
 [ -n "${DORRITRA_TESTS_LOCKED:-}" ] || DORRITRA_TESTS_LOCKED=1 exec flock -o /tmp/dorritra-tests.lock bash "$0" "$@"
 cd "$(dirname "$0")/.."
@@ -12,7 +13,8 @@ bash stubs/up.sh --fresh
 out=tests/bin/Debug/net48
 rm -f "$out"/DataBackup/*.bak "$out"/colset.json "$out"/EventLog.txt "$out"/results.xml "$out"/run.log
 set +e
-(cd "$out" && xvfb-run -a -s "-screen 0 1400x900x24" timeout -s QUIT -k 30 900 mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@") 2>&1 | tee "$out/run.log"
+(cd "$out" && xvfb-run -a -s "-screen 0 1400x900x24" bash -c \
+  'for _ in $(seq 100); do [ -S "/tmp/.X11-unix/X${DISPLAY#:}" ] && break; sleep 0.1; done; exec "$@"' _ timeout -s QUIT -k 30 900 mono xunit.console.exe DorriTra.Tests.dll -noappdomain -parallel none -xml results.xml "$@") 2>&1 | tee "$out/run.log"
 rc=${PIPESTATUS[0]}
 # After a hang, the threads that stand in the program's or the tests' code, with their top frames.
 [ -f "$out/results.xml" ] || awk -v lib='^(System|Xunit|Mono|Microsoft|TestFramework|<unknown>|\\(wrapper)' '
