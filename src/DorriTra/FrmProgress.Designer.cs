@@ -1,8 +1,5 @@
-using Microsoft.VisualBasic.CompilerServices;
-
 namespace DorriTra
 {
-    [DesignerGenerated()]
     public partial class FrmProgress : System.Windows.Forms.Form
     {
 
@@ -70,40 +67,8 @@ namespace DorriTra
             Text = "Progress Status";
             ResumeLayout(false);
         }
-        internal virtual System.Windows.Forms.ProgressBar ProgressBar1
-        {
-            [System.Diagnostics.DebuggerNonUserCode()]
-            get
-            {
-                return _ProgressBar1;
-            }
 
-            [System.Diagnostics.DebuggerNonUserCode(), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
-            set
-            {
-                _ProgressBar1 = value;
-            }
-        }
-
-        [System.Diagnostics.DebuggerBrowsable(System.Diagnostics.DebuggerBrowsableState.Never)]
-        private System.Windows.Forms.ProgressBar _ProgressBar1;
-
-        internal virtual System.Windows.Forms.Label lblStatus
-        {
-            [System.Diagnostics.DebuggerNonUserCode()]
-            get
-            {
-                return _lblStatus;
-            }
-
-            [System.Diagnostics.DebuggerNonUserCode(), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
-            set
-            {
-                _lblStatus = value;
-            }
-        }
-
-        [System.Diagnostics.DebuggerBrowsable(System.Diagnostics.DebuggerBrowsableState.Never)]
-        private System.Windows.Forms.Label _lblStatus;
+        internal System.Windows.Forms.ProgressBar ProgressBar1;
+        internal System.Windows.Forms.Label lblStatus;
     }
 }

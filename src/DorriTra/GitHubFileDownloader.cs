@@ -1,7 +1,5 @@
-using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Net.Http;
-using System.Runtime.CompilerServices;
 using System.Threading.Tasks;
 namespace DorriTra
 {
@@ -11,9 +9,9 @@ namespace DorriTra
         private const string PersonalAccessToken = "<GITHUB_ACCESS_TOKEN>";
         public async Task DownloadFileAsync()
         {
-            try
+            // A fresh client per call, disposed here even when the request fails.
+            using (HttpClient client = new HttpClient())
             {
-                HttpClient client = new HttpClient();
                 try
                 {
                     client.DefaultRequestHeaders.Add("Authorization", string.Format("Bearer {0}", PersonalAccessToken));
@@ -32,29 +30,8 @@ namespace DorriTra
                 }
                 catch (Exception ex)
                 {
-                    // Records the exception in the Visual Basic Err state, then clears it after
-                    // printing, so no error state outlives this handler.
-                    ProjectData.SetProjectError(ex);
-                    Exception ex2 = ex;
-                    Console.WriteLine(string.Format("Error: {0}", ex2.Message));
-                    ProjectData.ClearProjectError();
+                    Console.WriteLine(string.Format("Error: {0}", ex.Message));
                 }
-                finally
-                {
-                    // A fresh client per call, disposed here even when the request fails.
-                    if (client != null)
-                    {
-                        client.Dispose();
-                    }
-                }
-            }
-            catch (Exception ex3)
-            {
-                // Catches only what escapes the inner block, such as a failure creating the
-                // client; it is rethrown to the caller unchanged.
-                ProjectData.SetProjectError(ex3);
-                ProjectData.ClearProjectError();
-                throw;
             }
         }
     }
