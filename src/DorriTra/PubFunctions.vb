@@ -123,7 +123,7 @@ Public Module PubFunctions
             Using connection As New SqlConnection(GlobalVariables.ConnectionString)
                 connection.Open()
                 Using command As New SqlCommand(updateQuery, connection)
-                    Dim rowsAffected As Integer = command.ExecuteNonQuery()
+                    command.ExecuteNonQuery()
                 End Using
             End Using
             MessageBox.Show("MailSent flag updated successfully for all existing records.", "Success", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -201,7 +201,7 @@ Public Module PubFunctions
     Public Function CheckInternetConnection() As Boolean
         Try
             Using wClient As New System.Net.WebClient
-                Dim dResult As Byte() = wClient.DownloadData("https://www.google.com/")
+                wClient.DownloadData("https://www.google.com/")
                 Return True
             End Using
         Catch ex As Exception
@@ -290,8 +290,7 @@ Public Module PubFunctions
         ' Assuming the timestamp is in the third <br> element
         If brNodes IsNot Nothing AndAlso brNodes.Count >= 3 Then
             Dim timestampNode As HtmlNode = brNodes(2).NextSibling
-            Dim timestamp As String = timestampNode.InnerText.Trim()
-            Return timestamp
+            Return timestampNode.InnerText.Trim()
         End If
 
         ' Return an empty string if the timestamp cannot be found
@@ -381,7 +380,7 @@ Public Module PubFunctions
                 End Try
             End If
 
-            Dim backupFileName As String = "DorriTraBackup-" & Format(DateValue(CStr(DateTime.Now)), "dd-MM-yyyy") & ".bak"
+            Dim backupFileName As String = "DorriTraBackup-" & Format(Date.Today, "dd-MM-yyyy") & ".bak"
             Dim fullBackupPath As String = Path.Combine(backupFolder, backupFileName)
 
             Try
@@ -410,11 +409,8 @@ Public Module PubFunctions
 
         FrmAppSettings.Cursor = Cursors.WaitCursor
 
-        ' Get the connection string
-        Dim resolvedCS As String = GlobalVariables.ConnectionString
-
         ' Create a SqlConnection object
-        Dim dbConn As New SqlConnection(resolvedCS)
+        Dim dbConn As New SqlConnection(GlobalVariables.ConnectionString)
 
         ' Open the database connection
         dbConn.Open()
@@ -517,9 +513,7 @@ L1:
     End Class
 
     Public Sub SaveColumnSettingsToJson()
-        Dim selectedColumnIndex As Integer
         If FrmIMDataMGR.ADGV2.CurrentCell IsNot Nothing Then
-            selectedColumnIndex = FrmIMDataMGR.ADGV2.CurrentCell.ColumnIndex
             Dim settings As New ADGV2ViewSettings With {
             .ColumnCount = FrmIMDataMGR.ADGV2.Columns.Count,
             .Columns = New List(Of ADGV2ColumnSettings)
@@ -633,9 +627,7 @@ L1:
 
     Public Function CreateDatabase(ByVal companyName As String) As String
 
-        Dim defaultDatabaseNameValue As String = "MINONIA1"
-        Dim databaseName As String = defaultDatabaseNameValue
-        Dim updatedDatabaseNameValue As String
+        Dim databaseName As String = "MINONIA1"
         Dim counter As Integer = 1
 
         Using connection As New SqlConnection(GlobalVariables.ConnectionString)
@@ -652,14 +644,11 @@ L1:
                     While Convert.ToInt32(checkCmd.ExecuteScalar()) > 0
                         counter += 1
                         ' Database name already exists, generate a new unique name
-                        Dim nameLength As Integer = databaseName.Length
-                        updatedDatabaseNameValue = databaseName.Substring(0, nameLength - 1) & counter.ToString()
-                        databaseName = updatedDatabaseNameValue
+                        databaseName = databaseName.Substring(0, databaseName.Length - 1) & counter.ToString()
                         checkCmd.Parameters("@DatabaseName").Value = databaseName
-                        Dim dataDirectory As String = AppDomain.CurrentDomain.BaseDirectory
                         Dim updatedConnectionString As String = GlobalVariables.ConnectionString
-                        updatedConnectionString = updatedConnectionString.Replace("|DataDirectory|", dataDirectory)
-                        updatedConnectionString = updatedConnectionString.Replace("MINONIA" & (counter - 1), updatedDatabaseNameValue)
+                        updatedConnectionString = updatedConnectionString.Replace("|DataDirectory|", AppDomain.CurrentDomain.BaseDirectory)
+                        updatedConnectionString = updatedConnectionString.Replace("MINONIA" & (counter - 1), databaseName)
                         GlobalVariables.ConnectionString = updatedConnectionString
                     End While
                 End Using
@@ -799,18 +788,18 @@ L1:
             End Using
 
             Dim currentVersion As Version = My.Application.Info.Version
-            Dim vStrLocal = (My.Application.Info.Version.ToString)
+            Dim localVersion As String = currentVersion.ToString()
             isUpdateAvailable = Version.Parse(availableVersion) > currentVersion
 
-            Dim tempString As String = availableVersion.TrimEnd() ' Trim any trailing characters
+            Dim serverVersion As String = availableVersion.TrimEnd() ' Trim any trailing characters
 
             If isUpdateAvailable Then
-                SessionData.VersionStatus = $"Local Version   :{vStrLocal}{Environment.NewLine}Server Version :{tempString}"
-                LogTrace($"Application Update is checked and Available Version is :{tempString} |")
+                SessionData.VersionStatus = $"Local Version   :{localVersion}{Environment.NewLine}Server Version :{serverVersion}"
+                LogTrace($"Application Update is checked and Available Version is :{serverVersion} |")
                 appStopwatch.Stop()
             Else
                 ' Update the label with version information
-                SessionData.VersionStatus = $"Local Version   :{vStrLocal}{Environment.NewLine}Server Version :{tempString}"
+                SessionData.VersionStatus = $"Local Version   :{localVersion}{Environment.NewLine}Server Version :{serverVersion}"
                 LogTrace($"Application Update is checked and No Updates Available! | ")
                 appStopwatch.Stop()
             End If
