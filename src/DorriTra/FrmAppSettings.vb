@@ -40,7 +40,7 @@ Public Class FrmAppSettings
         ChkAutoBackup.CheckState = If(CBool(My.Settings.AutoBackupEnabled), CheckState.Checked, CheckState.Unchecked)
         ChkAutoMail.CheckState = If(CBool(My.Settings.AutoMailEnabled), CheckState.Checked, CheckState.Unchecked)
         ChkMultiAcc.CheckState = If(CBool(My.Settings.MultiAccEnabled), CheckState.Checked, CheckState.Unchecked)
-        TxtInterval.Text = Integer.Parse(My.Settings.DownloadInterval.ToString) / 60
+        TxtInterval.Text = My.Settings.DownloadInterval / 60
         TxtReminderDays.Text = My.Settings.SetAutoReminderDays.ToString
         TxtAutoMailLimit.Text = My.Settings.AutoMailingLimit
         My.Settings.Save()
@@ -320,7 +320,6 @@ Public Class FrmAppSettings
 
         cacheTableSQL = Await CacheSettingsAsync()
 
-        Dim dbConnect As String = ConnectionString
         If Not cacheTableSQL Is Nothing AndAlso cacheTableSQL.Rows.Count > 0 Then
             LblLicenseDate.Text = cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("LicDate").ToString
             TxtCompany.Text = cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("CompanyName").ToString
@@ -333,7 +332,7 @@ Public Class FrmAppSettings
             CheckBoxSSL.Text = Trim(cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("SSL").ToString)
             TxtBackupPath.Text = Trim(cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("BackupPath").ToString)
             TxtAutoMailPath.Text = Trim(cacheTableSQL.Rows(cacheSettingsTableRowIndex).Item("AutoMailPath").ToString)
-            Dim MKDB1Connection As New SqlConnection(dbConnect)
+            Dim MKDB1Connection As New SqlConnection(ConnectionString)
             Try
                 MKDB1Connection.Open()
                 Dim getPathQuery As String = "SELECT physical_name FROM sys.database_files WHERE type = 0"
@@ -427,9 +426,8 @@ Public Class FrmAppSettings
 
     Private Sub BtnTestConn_Click(sender As Object, e As EventArgs) Handles BtnTestConn.Click
         If ConnectionString <> "" Then
-            Dim connString As String = ConnectionString
             Try
-                Using sqlConnection As New SqlConnection(connString)
+                Using sqlConnection As New SqlConnection(ConnectionString)
                     sqlConnection.Open()
                     MessageBox.Show("Connection successful!", "DorriTra Manager", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     sqlConnection.Close()
@@ -451,9 +449,9 @@ Public Class FrmAppSettings
             .FilterIndex = 1
             .RestoreDirectory = True
         End With
-        Using window = fileDialog
-            If window.ShowDialog = Windows.Forms.DialogResult.OK Then
-                TxtAutoMailPath.Text = window.FileName
+        Using fileDialog
+            If fileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+                TxtAutoMailPath.Text = fileDialog.FileName
             End If
         End Using
     End Sub

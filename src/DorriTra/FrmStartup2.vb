@@ -12,7 +12,7 @@ Public Class FrmStartup2
 
         Try
 
-            Me.Location = New Point(Val(FrmStartup.Location.X), FrmStartup.Location.Y)
+            Me.Location = New Point(FrmStartup.Location.X, FrmStartup.Location.Y)
 
             ChkBoxAccount1.Checked = True
             ChkBoxAccount1.Visible = False
@@ -366,7 +366,7 @@ Public Class FrmStartup2
     End Sub
 
     Private Sub FrmStartup2_KeyPress(sender As Object, e As KeyPressEventArgs) Handles MyBase.KeyPress
-        If e.KeyChar = Chr(13) Then ' Chr(13) represents Enter key
+        If e.KeyChar = ChrW(Keys.Enter) Then
             LoginButton.PerformClick()
         End If
     End Sub
