@@ -24,7 +24,7 @@ Partial Class FrmLeadDetails
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.LblLID = New System.Windows.Forms.Label()
-        Me.LalStatus = New System.Windows.Forms.Label()
+        Me.LblStatus = New System.Windows.Forms.Label()
         Me.LblRemark2 = New System.Windows.Forms.Label()
         Me.LblRemark1 = New System.Windows.Forms.Label()
         Me.LblCName = New System.Windows.Forms.Label()
@@ -67,18 +67,18 @@ Partial Class FrmLeadDetails
         Me.LblLID.Text = "Lead ID"
         Me.LblLID.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
-        'LalStatus
+        'LblStatus
         '
-        Me.LalStatus.BackColor = System.Drawing.Color.Transparent
-        Me.LalStatus.Font = New System.Drawing.Font("Segoe UI Semibold", 10.2!, System.Drawing.FontStyle.Bold)
-        Me.LalStatus.ForeColor = System.Drawing.Color.Transparent
-        Me.LalStatus.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-        Me.LalStatus.Location = New System.Drawing.Point(18, 740)
-        Me.LalStatus.Name = "LalStatus"
-        Me.LalStatus.Size = New System.Drawing.Size(170, 30)
-        Me.LalStatus.TabIndex = 1
-        Me.LalStatus.Text = "Lead Status"
-        Me.LalStatus.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.LblStatus.BackColor = System.Drawing.Color.Transparent
+        Me.LblStatus.Font = New System.Drawing.Font("Segoe UI Semibold", 10.2!, System.Drawing.FontStyle.Bold)
+        Me.LblStatus.ForeColor = System.Drawing.Color.Transparent
+        Me.LblStatus.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
+        Me.LblStatus.Location = New System.Drawing.Point(18, 740)
+        Me.LblStatus.Name = "LblStatus"
+        Me.LblStatus.Size = New System.Drawing.Size(170, 30)
+        Me.LblStatus.TabIndex = 1
+        Me.LblStatus.Text = "Lead Status"
+        Me.LblStatus.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'LblRemark2
         '
@@ -455,7 +455,7 @@ Partial Class FrmLeadDetails
         Me.Controls.Add(Me.LblCName)
         Me.Controls.Add(Me.LblRemark1)
         Me.Controls.Add(Me.LblRemark2)
-        Me.Controls.Add(Me.LalStatus)
+        Me.Controls.Add(Me.LblStatus)
         Me.Controls.Add(Me.LblLID)
         Me.ForeColor = System.Drawing.Color.White
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
@@ -469,7 +469,7 @@ Partial Class FrmLeadDetails
     End Sub
 
     Friend WithEvents LblLID As Label
-    Friend WithEvents LalStatus As Label
+    Friend WithEvents LblStatus As Label
     Friend WithEvents LblRemark2 As Label
     Friend WithEvents LblRemark1 As Label
     Friend WithEvents LblCName As Label

@@ -125,12 +125,6 @@ Public Class FrmLeadDetails
             ' Calculate the next SrNo
             Dim nextSrNo As Integer = If(maxSrNo IsNot Nothing, CInt(maxSrNo) + 1, 1)
 
-            ' Convert the number to a string
-            Dim nextSrNoGivenAsString As String = nextSrNo.ToString()
-
-            ' Convert the string to an integer
-            Dim nextSrNoGivenAsInteger As Integer = Integer.Parse(nextSrNoGivenAsString)
-
 
             ' Define the SQL query to insert the data into the LDetails table
             Dim insertQuery As String = "INSERT INTO LDetails (QID, SrNo, LeadDate, BName, CompName, Mob, BEmail, BCity, BState, BCountry, LType, ProdName, BAddress, AltEMail, AltMob, BReceiver, Remark1, Remark2, Status) VALUES (@QID, @SrNo, @LeadDate, @BName, @CompName, @Mob, @BEmail, @BCity, @BState, @BCountry, @LType, @ProdName, @BAddress, @AltEMail, @AltMob, @BReceiver, @Remark1, @Remark2, @Status)"
@@ -139,7 +133,7 @@ Public Class FrmLeadDetails
             Using command2 As New SqlCommand(insertQuery, connection)
                 ' Add the data to the insert query as parameters
                 command2.Parameters.AddWithValue("@QID", LID)
-                command2.Parameters.AddWithValue("@SrNo", nextSrNoGivenAsInteger)
+                command2.Parameters.AddWithValue("@SrNo", nextSrNo)
                 command2.Parameters.AddWithValue("@LeadDate", LeadDate)
                 command2.Parameters.AddWithValue("@BName", BName)
                 command2.Parameters.AddWithValue("@CompName", CompName)
