@@ -58,9 +58,7 @@ Public Class FrmSendMail
                             ' throws here, before anything is sent.
                             Dim files = Me.TxtBxFilePath.Text.Split(separator, StringSplitOptions.RemoveEmptyEntries)
                             For Each f As String In files
-                                Dim a As Attachment
-                                a = New System.Net.Mail.Attachment(Trim(f))
-                                EMail.Attachments.Add(a)
+                                EMail.Attachments.Add(New Attachment(Trim(f)))
                             Next
                         Else
                             'Do nothing
@@ -176,7 +174,7 @@ Public Class FrmSendMail
     End Sub
 
     Private Sub LblCloseSendMail_MouseLeave(sender As Object, e As EventArgs) Handles LblCloseSendMail.MouseLeave
-        Me.LblCloseSendMail.BackColor = Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(64, Byte), Integer), CType(CType(64, Byte), Integer))
+        Me.LblCloseSendMail.BackColor = Color.FromArgb(0, 64, 64)
     End Sub
 
     Private Async Sub FrmSendMail_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -26,11 +26,11 @@ Public Class FrmWaPro
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        ' Value steps by 2 from 0 up to the default Maximum of 100, so it lands exactly on 100
+        ' Value steps by 2 from 0 up to the default Maximum of 100, so it lands exactly on Maximum
         ' after 50 ticks. A step that does not divide 100 would miss the check below, and the
         ' setter throws once Value passes Maximum.
         ProgressBar1.Value += 2
-        Dim percentage As Double = CDbl(ProgressBar1.Value) / ProgressBar1.Maximum
+        Dim percentage As Double = ProgressBar1.Value / ProgressBar1.Maximum
 
 
         LblSpinner.Visible = True
@@ -38,7 +38,7 @@ Public Class FrmWaPro
         LblSpinner.Text = spinnerFrames(spinnerIndex)
         spinnerIndex = (spinnerIndex + 1) Mod spinnerFrames.Length
         UpdateBackgroundColor(LblSpinner, percentage)
-        If ProgressBar1.Value = 100 Then
+        If ProgressBar1.Value = ProgressBar1.Maximum Then
             Timer1.Enabled = False
             ProgressBar1.Value = 0
             LblSpinner.Visible = False
@@ -69,10 +69,7 @@ Public Class FrmWaPro
         Dim endColor As Color = colors(Math.Min(segmentIndex + 1, segmentCount - 1))
 
 
-        Dim interpolatedColor As Color = InterpolateColors(startColor, endColor, segmentPercentage)
-
-
-        targetLabel.ForeColor = interpolatedColor
+        targetLabel.ForeColor = InterpolateColors(startColor, endColor, segmentPercentage)
     End Sub
 
     Private Function InterpolateColors(startColor As Color, endColor As Color, percentage As Double) As Color
@@ -83,8 +80,7 @@ Public Class FrmWaPro
         Dim green As Integer = Math.Max(Math.Min((1 - percentage) * startColor.G + percentage * endColor.G, 255), 0)
         Dim blue As Integer = Math.Max(Math.Min((1 - percentage) * startColor.B + percentage * endColor.B, 255), 0)
 
-        Dim interpolatedColor As Color = Color.FromArgb(red, green, blue)
-        Return interpolatedColor
+        Return Color.FromArgb(red, green, blue)
     End Function
 
 
@@ -218,13 +214,9 @@ Public Class FrmWaPro
             .Filter = "Text Files (*.txt)|*.txt|All Files (*.*)|*.*",
             .Title = "Select a Text File"
         }
-            fileDialog.Filter = "Text Files (*.txt)|*.txt|All Files (*.*)|*.*"
-            fileDialog.Title = "Select a Text File"
             fileDialog.InitialDirectory = System.Windows.Forms.Application.StartupPath
             If fileDialog.ShowDialog() = DialogResult.OK Then
-                Dim filePath As String = fileDialog.FileName
-                Dim fileContent As String = File.ReadAllText(filePath)
-                RichTxtWaProMsg.Text = fileContent
+                RichTxtWaProMsg.Text = File.ReadAllText(fileDialog.FileName)
             End If
         End Using
         TxtAttchPath.Text = ""
@@ -234,8 +226,6 @@ Public Class FrmWaPro
 
         RecordId = CInt(My.Settings.MobileNoListIndex)
         Await ResetUIAsync()
-        Dim toBeUpdatedMobileNumber As String
-        toBeUpdatedMobileNumber = Me.TxtSelectedNumber.Text
         LblWaProServer.Text = "WaPro Server IP: " & My.Settings.WaProServerIP
 
         Try
@@ -300,10 +290,10 @@ Public Class FrmWaPro
             ' straight away with its own status text.
             LblStatusMsg.Text = serializer.Serialize(parsedResponse)
 
-            If parsedResponse IsNot Nothing AndAlso parsedResponse.User IsNot Nothing AndAlso parsedResponse.User.ToString <> "" Then
+            If parsedResponse IsNot Nothing AndAlso parsedResponse.User IsNot Nothing AndAlso parsedResponse.User <> "" Then
                 ' ConnectedMob must be set before UpdateUIConnectedState, which writes it into
                 ' LblConnecteTo.
-                ConnectedMob = parsedResponse.User.ToString()
+                ConnectedMob = parsedResponse.User
             End If
 
             If parsedResponse IsNot Nothing AndAlso parsedResponse.Connected Then
@@ -445,7 +435,7 @@ Public Class FrmWaPro
                 If parsedResponse IsNot Nothing AndAlso parsedResponse.Data IsNot Nothing Then
                     ' A gateway message containing "on whatsapp" is taken to mean the number is
                     ' not registered. Any non-success status returns False.
-                    If parsedResponse.Data.Message.ToString.IndexOf("on whatsapp", System.StringComparison.OrdinalIgnoreCase) >= 0 Then
+                    If parsedResponse.Data.Message.IndexOf("on whatsapp", System.StringComparison.OrdinalIgnoreCase) >= 0 Then
                         LblStatusMsg.Text = "Mobile Number: " & TxtSelectedNumber.Text & " is not registered on WhatsApp!"
                     Else
                         LblStatusMsg.Text = "Unknown error occurred."
