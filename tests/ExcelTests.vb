@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job J18: the grid exported to Excel and imported back (ClosedXML) through the Utility menu's
+''' The grid exported to Excel and imported back (ClosedXML) through the Utility menu's
 ''' items, raised directly as the menu is behind the licence lock, with their file dialogs answered.
 ''' </summary>
 Public Class ExcelTests

@@ -1,8 +1,8 @@
 Imports System.Threading
 
 ''' <summary>
-''' Jobs J7 (download leads), J8 (save downloaded leads) and J9 (auto-download), against the lead
-''' API stand-in (stubs/internet/leads.json). Handlers behind the licence lock are raised directly.
+''' Download leads, save downloaded leads and auto-download, against the lead API stand-in
+''' (stubs/internet/leads.json). Handlers behind the licence lock are raised directly.
 ''' Each test leaves My.Settings, the key and the date range as it found them, and LDetails
 ''' without the stand-in's leads.
 ''' </summary>

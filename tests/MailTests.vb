@@ -2,8 +2,8 @@ Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Jobs J13 (a mail to the current lead) and J14 (bulk mail from the menu, and the auto-mail after
-''' an auto-download tick). Handlers behind the licence lock are raised directly; the mails are
+''' A mail to the current lead, and bulk mail from the menu and the auto-mail after an
+''' auto-download tick. Handlers behind the licence lock are raised directly; the mails are
 ''' read from the SMTP stand-in's outbox.
 ''' </summary>
 Public Class MailTests

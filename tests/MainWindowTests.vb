@@ -1,6 +1,6 @@
 ''' <summary>
-''' Jobs J4 (load), J5 (the month's leads), J6 (next and previous), J10 (lead details), J11
-''' (delete rows) and J12 (grid layout saved on close). Handlers behind the licence lock are
+''' The main window's load, the month's leads, next and previous, lead details, delete rows
+''' and the grid layout saved on close. Handlers behind the licence lock are
 ''' raised directly.
 ''' </summary>
 Public Class MainWindowTests

@@ -1,6 +1,6 @@
 Imports HtmlAgilityPack
 
-''' <summary>Job J19: the public calls nothing in the program calls, each through its own code.</summary>
+''' <summary>The public calls nothing in the program calls, each through its own code.</summary>
 Public Class PublicCallsTests
     <Fact>
     Public Sub TimestampIsTheTextAfterTheThirdBreak()

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Jobs J16 (App Settings: load, save, the database settings file, test connection, backup,
-''' add company, the X label and the field checks) and J17 (manage users). What a test changes
+''' App Settings (load, save, the database settings file, test connection, backup, add company,
+''' the X label and the field checks) and Manage Users. What a test changes
 ''' (the Settings rows, My.Settings, DBSettings.txt, the connection, the Users rows) is put back.
 ''' </summary>
 Public Class SettingsTests

@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-''' <summary>Jobs J1 (start), J2 (log in) and J3 (change user).</summary>
+''' <summary>Start, log in and change user.</summary>
 Public Class StartupTests
     Private Shared Function ColumnCount(table As String, column As String) As Integer
         Return CInt(Scalar("SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = @p0 AND COLUMN_NAME = @p1", table, column))

@@ -1,7 +1,7 @@
 Imports System.Net
 
 ''' <summary>
-''' Job J15: FrmWaPro, opened by the main window's WhatsApp button (raised, as it is behind the
+''' FrmWaPro, opened by the main window's WhatsApp button (raised, as it is behind the
 ''' licence lock) against the WaPro gateway stand-in. The gateway starts not connected; a phone
 ''' scans through the stand-in's scan address.
 ''' </summary>
